@@ -1,0 +1,170 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.Management;
+using System.Security.Cryptography;
+using System.Text;
+
+namespace BrasaVik.API.Utils
+{
+    public class HWID
+    {
+        private static string mMachineKey = String.Empty;
+
+        public static String Value()
+        {
+            if (!String.IsNullOrEmpty(mMachineKey))
+            {
+                return mMachineKey;
+            }
+
+            return mMachineKey = EncyptString("CPU >> " + CPUID() + "\nBIOS >> " + BIOSID() + "\nBASE >> " +
+                                              MotherboardID() + "\nVIDEO >> " + VideoID() +
+                                              "\nMAC >> " + NetworkID());
+        }
+
+        private static String EncyptString(String @string)
+        {
+            MD5CryptoServiceProvider md5CryptoServiceProvider = new MD5CryptoServiceProvider();
+            Byte[] bytes = Encoding.ASCII.GetBytes(@string);
+            return EncyptString(md5CryptoServiceProvider.ComputeHash(bytes));
+        }
+
+        private static String EncyptString(IList<Byte> data)
+        {
+            String str = String.Empty;
+            for (int index = 0; index < data.Count; ++index)
+            {
+                Int32 num1 = data[index];
+                Int32 num2 = num1 & 15;
+                Int32 num3 = num1 >> 4 & 15;
+                if (num3 > 9)
+                {
+                    str += ((char) (num3 - 10 + 65)).ToString(CultureInfo.InvariantCulture);
+                }
+                else
+                {
+                    str += num3.ToString(CultureInfo.InvariantCulture);
+                }
+
+                if (num2 > 9)
+                {
+                    str += ((char) (num2 - 10 + 65)).ToString(CultureInfo.InvariantCulture);
+                }
+                else
+                {
+                    str += num2.ToString(CultureInfo.InvariantCulture);
+                }
+
+                if (index + 1 != data.Count && (index + 1) % 2 == 0)
+                {
+                    str += "-";
+                }
+            }
+
+            return str;
+        }
+
+        private static String BaseProperty(
+            string wmiClass,
+            string wmiProperty,
+            string wmiMustBeTrue)
+        {
+            String str = "";
+            foreach (ManagementBaseObject instance in new ManagementClass(wmiClass).GetInstances())
+            {
+                if (!(instance[wmiMustBeTrue].ToString() != "False") && !(str != ""))
+                {
+                    try
+                    {
+                        str = instance[wmiProperty].ToString();
+                        break;
+                    }
+                    catch
+                    {
+                    }
+                }
+            }
+
+            return str;
+        }
+
+        private static String BaseProperty(string wmiClass, string wmiProperty)
+        {
+            String str = "";
+            foreach (ManagementBaseObject instance in new ManagementClass(wmiClass).GetInstances())
+            {
+                if (!(str != ""))
+                {
+                    try
+                    {
+                        str = instance[wmiProperty].ToString();
+                        if (str != null)
+                        {
+                            break;
+                        }
+                    }
+                    catch
+                    {
+                    }
+                }
+            }
+
+            return str;
+        }
+
+        private static String CPUID()
+        {
+            String str = BaseProperty("Win32_Processor", "UniqueId");
+            if (str != "")
+            {
+                return str;
+            }
+
+            str = BaseProperty("Win32_Processor", "ProcessorId");
+            if (str != "")
+            {
+                return str;
+            }
+
+            str = BaseProperty("Win32_Processor", "Name");
+            if (str == "")
+            {
+                str = BaseProperty("Win32_Processor", "Manufacturer");
+            }
+
+            str += BaseProperty("Win32_Processor", "MaxClockSpeed");
+            return str;
+        }
+
+        private static String BIOSID()
+        {
+            return BaseProperty("Win32_BIOS", "Manufacturer") + BaseProperty("Win32_BIOS", "SMBIOSBIOSVersion") +
+                   BaseProperty("Win32_BIOS", "IdentificationCode") + BaseProperty("Win32_BIOS", "SerialNumber") +
+                   BaseProperty("Win32_BIOS", "ReleaseDate") + BaseProperty("Win32_BIOS", "Version");
+        }
+
+        private static String DiskID()
+        {
+            return BaseProperty("Win32_DiskDrive", "Model") + BaseProperty("Win32_DiskDrive", "Manufacturer") +
+                   BaseProperty("Win32_DiskDrive", "Signature") + BaseProperty("Win32_DiskDrive", "TotalHeads");
+        }
+
+        private static String MotherboardID()
+        {
+            return BaseProperty("Win32_BaseBoard", "Model") + BaseProperty("Win32_BaseBoard", "Manufacturer") +
+                   BaseProperty("Win32_BaseBoard", "Name") + BaseProperty("Win32_BaseBoard", "SerialNumber");
+        }
+
+        private static String VideoID()
+        {
+            return BaseProperty("Win32_VideoController", "DriverVersion") +
+                   BaseProperty("Win32_VideoController", "Name");
+        }
+
+        private static String NetworkID()
+        {
+            return BaseProperty("Win32_NetworkAdapterConfiguration", "MACAddress", "IPEnabled");
+        }
+    }
+}

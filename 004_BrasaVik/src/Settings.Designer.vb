@@ -1,0 +1,52 @@
+Partial Class Settings
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents DarkButton1 As Button
+    Friend WithEvents DarkButton2 As Button
+    Friend WithEvents DarkLabel19 As Label
+    Friend WithEvents DarkButton3 As Button
+    Friend WithEvents DarkButton4 As Button
+    Friend WithEvents DarkButton5 As Button
+    Friend WithEvents NumericUpDown1 As NumericUpDown
+    Friend WithEvents DarkCheckBox1 As CheckBox
+    Friend WithEvents DarkCheckBox2 As CheckBox
+    Friend WithEvents DarkLabel5 As Label
+    Friend WithEvents DarkTrackBar1 As TrackBar
+    Friend WithEvents DarkLabel8 As Label
+    Friend WithEvents DarkCheckBox3 As CheckBox
+    Friend WithEvents DarkLabel3 As Label
+    Friend WithEvents DarkButton9 As Button
+    Friend WithEvents ContextMenuStrip1 As ContextMenuStrip
+    Friend WithEvents AddTaskToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ContextMenuStrip2 As ContextMenuStrip
+    Friend WithEvents ExportConfigurationToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ContextMenuStrip3 As ContextMenuStrip
+    Friend WithEvents RemoveFileToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ContextMenuStrip4 As ContextMenuStrip
+    Friend WithEvents RemoveEntryToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents Panel2 As Panel
+    Friend WithEvents DarkGrid1 As DataGridView
+    Friend WithEvents DarkGrid2 As DataGridView
+    Friend WithEvents ApplicationNameDataGridViewTextBoxColumn As DataGridViewTextBoxColumn
+    Friend WithEvents ApplicationPathDataGridViewTextBoxColumn As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn1 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn2 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn3 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn4 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn5 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn6 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn7 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn8 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn9 As DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn10 As DataGridViewTextBoxColumn
+    Friend WithEvents DarkLabel7 As Label
+    Friend WithEvents DarkButton10 As Button
+    Friend WithEvents DarkButton11 As Button
+    Friend WithEvents DarkCheckBox4 As CheckBox
+    Friend WithEvents DarkButton12 As Button
+    Friend WithEvents DarkTextBox1 As TextBox
+    Friend WithEvents DarkTextBox2 As TextBox
+    Friend WithEvents DarkTextBox3 As TextBox
+    Friend WithEvents DarkTextBox4 As TextBox
+End Class
