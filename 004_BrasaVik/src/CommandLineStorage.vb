@@ -25,6 +25,18 @@ Partial Public Class CommandLineStorage
         End Using
     End Function
 
+    Public Function DoesCommandLineExists(item As String) As Boolean
+        Using connection As SQLiteConnection = Storage.GetConnection(_filePath)
+            Using command As New SQLiteCommand(connection)
+                command.CommandText = String.Format(CultureInfo.InvariantCulture, "SELECT * FROM {0} WHERE {1} = ?", Strs._178, Strs._177)
+                Storage.SetStringTypeCommandParameters(command, Strs._177, item)
+                Using reader = command.ExecuteReader()
+                    Return reader.Read()
+                End Using
+            End Using
+        End Using
+    End Function
+
     Public Function GetAllCommandLines() As IList(Of String)
         Dim applications As IList(Of String) = New List(Of String)()
         Using connection As SQLiteConnection = Storage.GetConnection(_filePath)

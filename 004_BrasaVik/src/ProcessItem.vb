@@ -45,6 +45,50 @@ Public Class ProcessItem
     End Sub
 
     ''' <summary>
+    ''' Initializes a new instance of the <see cref="ProcessItem"/> class with the details of the snapshot history.
+    ''' </summary>
+    Public Sub New(ByVal snapshotTime As DateTime, ByVal userName As String, ByVal analysisResult As String, ByVal fileTypeValue As Integer,
+                   ByVal processID As Int32, ByVal processName As String, ByVal processPath As String, ByVal processHash As String,
+                   ByVal publisher As String, ByVal commandLine As String, ByVal fileSizeValue As ULong, ByVal parentProcessID As Int32,
+                   ByVal parentName As String, ByVal parentPath As String, ByVal manuallyAllowed As Integer, ByVal falsePositive As Integer,
+                   ByVal scanResultValue As Integer, ByVal scanDate As DateTime, ByVal threatsDetected As Integer, ByVal engineCount As Integer,
+                   ByVal falsePositives As Integer, ByVal composite As Double)
+        Me.New(processID, processName, processPath, processHash, commandLine)
+        Me.User = userName
+        Me.Action = analysisResult
+        Me.FileType = fileTypeValue
+        Me.ProcessPublisher = publisher
+        Me.FileSize = fileSizeValue
+        Me.ParentProcessName = parentName
+        Me.ParentProcessPath = parentPath
+        Me.UserManuallyAllowed = manuallyAllowed
+        Me.UserFalsePositive = falsePositive
+        Me.ScanResult = scanResultValue
+        Me.VTScanDate = scanDate
+        Me.VTThreatsDetected = threatsDetected
+        Me.VTEngineCount = engineCount
+        Me.VTFalsePositives = falsePositives
+        Me.VoodooAiComposite = composite
+    End Sub
+
+    ' The details kept in the snapshot history
+    <DataMember()> Public Property User As String
+    <DataMember()> Public Property Action As String
+    <DataMember()> Public Property FileType As Integer
+    <DataMember()> Public Property ProcessPublisher As String
+    <DataMember()> Public Property FileSize As ULong
+    <DataMember()> Public Property ParentProcessName As String
+    <DataMember()> Public Property ParentProcessPath As String
+    <DataMember()> Public Property UserManuallyAllowed As Integer
+    <DataMember()> Public Property UserFalsePositive As Integer
+    <DataMember()> Public Property ScanResult As Integer
+    <DataMember()> Public Property VTScanDate As DateTime
+    <DataMember()> Public Property VTThreatsDetected As Integer
+    <DataMember()> Public Property VTEngineCount As Integer
+    <DataMember()> Public Property VTFalsePositives As Integer
+    <DataMember()> Public Property VoodooAiComposite As Double
+
+    ''' <summary>
     ''' Gets or sets the process ID
     ''' </summary>
     <DataMember()> _

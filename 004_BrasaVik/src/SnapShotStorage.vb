@@ -1,6 +1,6 @@
 Imports System.Data.SQLite
 Imports System.Globalization
-Public Class SnapShotStorage
+Partial Public Class SnapShotStorage
     Private ReadOnly uu As String
     Public Shared ReadOnly CreateTable As String
     Shared Sub New()
@@ -116,7 +116,7 @@ Public Class SnapShotStorage
                 "vtcomposite",
                 "vtanalysisresult")
 
-                    Storage.uv(command, "snapshottimestamp", DateTime.Now)
+                    Storage.SetDateTimeTypeCommandParameters(command, "snapshottimestamp", DateTime.Now)
                     Storage.SetStringTypeCommandParameters(command, "username", item.User)
                     Storage.SetStringTypeCommandParameters(command, "vtanalysisresult", item.Action)
                     Storage.SetIntTypeCommandParameters(command, "filetype", item.FileType)
@@ -131,7 +131,7 @@ Public Class SnapShotStorage
                     Storage.SetIntTypeCommandParameters(command, "manualallow", item.UserManuallyAllowed)
                     Storage.SetIntTypeCommandParameters(command, "userfalsepositive", item.UserFalsePositive)
                     Storage.SetIntTypeCommandParameters(command, "scanresult", item.ScanResult)
-                    Storage.uv(command, "vtscandate", item.VTScanDate)
+                    Storage.SetDateTimeTypeCommandParameters(command, "vtscandate", item.VTScanDate)
                     Storage.SetIntTypeCommandParameters(command, "vtthreatsdetected", item.VTThreatsDetected)
                     Storage.SetIntTypeCommandParameters(command, "vtenginecount", item.VTEngineCount)
                     Storage.SetIntTypeCommandParameters(command, "vtfalsepositives", item.VTFalsePositives)

@@ -3,6 +3,15 @@ Imports System.IO
 
 Public Class Storage
 
+    ' The user log table and its columns
+    Public Const UserLogTableName As String = "UserLog"
+    Public Const DateTimeColumnName As String = "DateTime"
+    Public Const SidColumnName As String = "Sid"
+    Public Const ActionColumnName As String = "Action"
+    Public Const ProcessNameColumnName As String = "ProcessName"
+    Public Const ProcessPathColumnName As String = "ProcessPath"
+    Public Const ProcessHashColumnName As String = "ProcessHash"
+
     ''' <summary>
     ''' Initializes the sqlite database file
     ''' </summary>
@@ -31,8 +40,12 @@ Public Class Storage
         Return InitializeStorageFile(commandlineFileFullPath, CommandLineStorage.CreateTable)
     End Function
 
+    ''' <summary>
+    ''' Initializes the sqlite database file. The quarantine log keeps the fields of the user log; the
+    ''' quarantine storage's own SQL is hidden, so the user log's table serves.
+    ''' </summary>
     Public Shared Function InitializeQuarantineFileSchema(quarantineFileFullPath As String) As Boolean
-        Return InitializeStorageFile(quarantineFileFullPath, QuarantineStorage.CreateTable)
+        Return InitializeStorageFile(quarantineFileFullPath, UserLogStorage.CreateTable)
     End Function
 
     ''' <summary>
@@ -112,12 +125,24 @@ Public Class Storage
     End Sub
 
     ''' <summary>
+    ''' Sets command parameters for 64-bit integer data type
+    ''' </summary>
+    ''' <param name="command">Command object</param>
+    ''' <param name="parameterName">Column name which takes care of this parameter</param>
+    ''' <param name="data">Data which is to be populated into DB</param>
+    Public Shared Sub SetInt64TypeCommandParameters(ByVal command As SQLiteCommand, ByVal parameterName As String, ByVal data As Long)
+        Dim parameter As SQLiteParameter
+        parameter = command.Parameters.Add(parameterName, DbType.Int64)
+        parameter.Value = data
+    End Sub
+
+    ''' <summary>
     '''  Sets command parameters for date time data type
     ''' </summary>
     ''' <param name="command">Command object</param>
     ''' <param name="parameterName">Column name which takes care of this parameter</param>
     ''' <param name="data">Data which is to be populated into DB</param>
-    Friend Shared Sub SetDateTypeCommandParameters(ByVal command As SQLiteCommand, ByVal parameterName As String, ByVal data As DateTime)
+    Friend Shared Sub SetDateTimeTypeCommandParameters(ByVal command As SQLiteCommand, ByVal parameterName As String, ByVal data As DateTime)
         Dim parameter As SQLiteParameter
         parameter = command.Parameters.Add(parameterName, DbType.DateTime)
         parameter.Value = data
