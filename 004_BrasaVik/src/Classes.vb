@@ -41,6 +41,9 @@ Public Enum RegistrationResult As Integer
     ServerReponseError = 4
 End Enum
 
+' Main.6 names this enum as Global.VSMode, so it stands in the global namespace.
+Namespace Global
+
 <DataContract()>
 Public Enum VSMode As Integer
     <EnumMember()>
@@ -60,3 +63,5 @@ Public Enum VSMode As Integer
     <EnumMember()>
     ScanAllow = 6
 End Enum
+
+End Namespace

@@ -1,4 +1,5 @@
 Public Class CommandLineHandler
+    Private Shared ReadOnly New_Command_Line_Safe_List As String() = Enumerable.Repeat("", 50).ToArray() ' hidden
     Public Shared Function CompareCommandLine(ByRef newProcessCommandLine As String, ByRef allows As Boolean)
         Try
             If newProcessCommandLine Is Nothing Then
@@ -210,7 +211,7 @@ Public Class CommandLineHandler
                     If newProcessCommandLine.Contains(Chr(34)) = False And newProcessCommandLine.Contains(Chr(39)) = False Then
 
                         For Each c In New_Command_Line_Safe_List
-                            Dim x As Integer = Levenshtein_distance(newProcessCommandLine, c)
+                            Dim x As Integer = Utilities.Levenshtein_distance(newProcessCommandLine, c)
                             If x < 35 Then
                                 allows = True
                                 Exit For

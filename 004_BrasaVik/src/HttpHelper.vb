@@ -82,7 +82,7 @@ Public Class HttpHelper
 
             Try
 
-                If LocalSettings.method_syncmasterlist = True Then
+                If LocalSettings.method_syncmasterlist = True AndAlso Utilities.CheckForInternetConnection() Then
 
                     Dim postString = String.Format(Base64.Decode("JXNjayUmc2twcz0lcyZzdmlkPSVz"),
                                                    LocalSettings.subscriberID,
@@ -104,7 +104,7 @@ Public Class HttpHelper
                                 Dim path = fields(0).ToLower
                                 Dim hash = fields(1).ToLower
                                 Dim method = fields(2).ToLower
-                                mpList.Add(New ProcessItem(0, path, hash, method))
+                                mpList.Add(New ProcessItem(0, path, hash, method, Nothing))
 
                             Next
 

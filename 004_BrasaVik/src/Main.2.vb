@@ -47,6 +47,16 @@ Partial Public Class Main
     Dim qq As IOFiles = New IOFiles
     Dim qr As String = Path.lb
     Dim qs As New UserLogStorage(qr)
+
+    ''' <summary>
+    ''' The user log (the settings window reads and clears it).
+    ''' </summary>
+    Friend ReadOnly Property UserLogs As UserLogStorage
+        Get
+            Return qs
+        End Get
+    End Property
+
     Dim qt As String = Path.lc
     Public snapshotStorage As New SnapShotStorage(qt)
     Dim qu As String = Path.ld

@@ -107,7 +107,7 @@ Partial Public Class Main
         AddHandler refreshTimer.Elapsed, AddressOf RefreshTimer_Elapsed
 
         'Make sure shield obeys its last state after a shutdown
-        AddHandler Microsoft.Win32.SystemEvents.SessionEnding, AddressOf OnSystemShutdown
+        AddHandler Microsoft.Win32.SystemEvents.SessionEnding, AddressOf Main_SessionEnding
 
         Try
             If MODE_DEV_LOCKED Then
@@ -157,6 +157,7 @@ Partial Public Class Main
 
             'initialize the application process tracker
             InitializePIDTracker()
+            InitializePowerMonitoring()
 
             'Initialize the advance process trackers
             If MODE_DEV <= "" Then

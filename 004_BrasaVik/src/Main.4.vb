@@ -54,6 +54,7 @@ Partial Public Class Main
 
                 SetMode(VSMode.SmartOFF)
 
+                OpenMiniPrompt("", Nothing, 0, False)
                 MiniPromptForm.PromptLB.Text = ""
                 MiniPromptForm.Refresh()
 

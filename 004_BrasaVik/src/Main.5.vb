@@ -108,9 +108,9 @@ Partial Public Class Main
                     ToggleVSInSmartMode(mode)
                 End If
                 If InvokeRequired Then
-                    BeginInvoke(New CheckForProgramsAndFeaturesDelegate(AddressOf CheckForProgramsAndFeatures), mode)
+                    BeginInvoke(New CheckForProgramsAndFeaturesDelegate(AddressOf CheckForConflictingWindow), mode)
                 Else
-                    CheckForProgramsAndFeatures(mode)
+                    CheckForConflictingWindow(mode)
                 End If
                 If iterator = 4 Then
                     If InvokeRequired Then

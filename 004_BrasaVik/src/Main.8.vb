@@ -211,7 +211,7 @@ Partial Public Class Main
         DBT_USERDEFINED = &HFFFF
     End Enum
 
-    <Security.Permissions.SecurityPermission(Security.Permissions.SecurityAction.LinkDemand, Flags:=Security.Permissions.SecurityPermissionFlag.UnmanagedCode)>
+    <Global.System.Security.Permissions.SecurityPermission(Global.System.Security.Permissions.SecurityAction.LinkDemand, Flags:=Global.System.Security.Permissions.SecurityPermissionFlag.UnmanagedCode)>
     Protected Overrides Sub WndProc(ByRef m As Message)
 
         Try
@@ -250,7 +250,7 @@ Partial Public Class Main
 
     ' Timer to Revert Back and Re-Enable the Minimized Prompt
 
-    Private Sub OnReactivatePrompt(sender As Object, e As System.Timers.ElapsedEventArgs) Handles MiniPromptReactivationTimer.Elapsed
+    Private Sub ReactivateShield(sender As Object, e As System.Timers.ElapsedEventArgs)
         ReactivateTimerElapsed()
     End Sub
 

@@ -120,9 +120,9 @@ Partial Public Class Main
     Try
       If disposing AndAlso components IsNot Nothing Then
         If SystemInfo.WindowsVersion >= "" Then
-          Handler.Dispose()
+          newProcessWatcher.Dispose()
         Else
-          HandlerXP.Dispose()
+          newProcessWatcherXP.Dispose()
         End If
         BrasaVikService.Close()
         components.Dispose()

@@ -53,3 +53,22 @@ Public Class ScanResult
         Return strResult
     End Function
 End Class
+
+Public Class Report
+    Public Property Scans As New List(Of ScanEngine)
+    Public Property ScanId As String
+    Public Property Md5 As String
+    Public Property Sha1 As String
+    Public Property Sha256 As String
+    Public Property Resource As String
+    Public Property ScanDate As String
+    Public Property Permalink As String
+    Public Property VerboseMsg As String
+    Public Property ResponseCode As Integer
+    Public Property Total As Integer
+    Public Property Positives As Integer
+
+    Public Function AreTherePositivesWithoutScanFailed() As Boolean
+        Return ResponseCode = 1 AndAlso Positives > 0
+    End Function
+End Class

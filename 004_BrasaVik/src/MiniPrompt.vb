@@ -1,6 +1,13 @@
 Imports System.Threading
 
 Public Class MiniPrompt
+
+    ''' <summary>
+    ''' The message label (the settings window names it so).
+    ''' </summary>
+    Friend Function MessageLabel() As Label
+        Return MainMessageLabel
+    End Function
     ' This is delegate for adding an event from a thread external to the
     ' main User Prompt form.
     Delegate Sub UpdateUserPromptFormDelegate()
@@ -9,6 +16,16 @@ Public Class MiniPrompt
     Delegate Sub CloseFormDelegate()
 
     Public _Main As Main
+
+    ' Seconds before the prompt closes on its own
+    Public Const DefaultTimeOutValue As Integer = 60
+
+    ' The message label (Main.4 names it so)
+    Public ReadOnly Property PromptLB As Label
+        Get
+            Return MainMessageLabel
+        End Get
+    End Property
 
     ' This is to store the messsage that is passed in to display on the form
     Dim mFormMessage As String
@@ -451,6 +468,15 @@ Public Class MiniPrompt
 
         CloseForm()
 
+    End Sub
+
+    ' Frame of the prompt and of its caption bar
+    Private Sub MiniPrompt_Paint(sender As Object, e As PaintEventArgs)
+        ControlPaint.DrawBorder(e.Graphics, Me.ClientRectangle, Color.Gray, ButtonBorderStyle.Solid)
+    End Sub
+
+    Private Sub CaptionBar_Paint(sender As Object, e As PaintEventArgs)
+        ControlPaint.DrawBorder(e.Graphics, CaptionBar.ClientRectangle, Color.Gray, ButtonBorderStyle.Solid)
     End Sub
 
 End Class

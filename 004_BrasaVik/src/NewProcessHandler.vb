@@ -42,7 +42,7 @@ nextt:
         Dim t3 As Integer
         Dim t As Integer
 
-        genEventLogs = False
+        GlobalVars.IsDisabling = False
 
         Do While Not shutdown
             gotNewThread = Nothing
@@ -164,15 +164,15 @@ nextt:
                             sameNameProcesses = Process.GetProcessesByName(Path.GetFileNameWithoutExtension(processPath).ToLower)
 
                             For Each p As Process In sameNameProcesses
-                                If Not seenProcessIds.Contains(CStr(p.Id)) Then
+                                If Not GlobalVars.UnkillableProcessCache.Contains(CStr(p.Id)) Then
                                     pid = p.Id
                                 End If
                             Next
 
-                            seenProcessIds.Clear()
+                            GlobalVars.UnkillableProcessCache.Clear()
 
                             For Each px As Process In Process.GetProcesses
-                                seenProcessIds.Add(CStr(px.Id))
+                                GlobalVars.UnkillableProcessCache.Add(CStr(px.Id))
                             Next
                         End If
 
@@ -181,7 +181,7 @@ nextt:
                         askUser = True
 
                         newItem = New ProcessItem(pid, loggedPath, processPath, mainForm.BrasaVikService.GetSHA256(processPath), processExe)
-                        currentClick = newItem
+                        GlobalVars.SelectedProcess = newItem
 
                         If newItem.ProcessPath.StartsWith("") Then
                             CheckHostCommandLine(newItem, allowed)
@@ -194,7 +194,7 @@ nextt:
                             End If
                         End If
 
-                        If IsWhitelisted(newItem) And adminPassword = Nothing Then
+                        If IsWhitelisted(newItem) And GlobalVars.authResult = Nothing Then
                             allowed = True
                         End If
 
@@ -214,7 +214,7 @@ nextt:
                             End If
                         End If
 
-                        If adminPassword <> Nothing AndAlso (newItem.ProcessName = "" Or
+                        If GlobalVars.authResult <> Nothing AndAlso (newItem.ProcessName = "" Or
                                 newItem.ProcessName = "" Or
                                 newItem.ProcessName = "" Or
                                 newItem.ProcessName = "" Or
@@ -231,12 +231,12 @@ nextt:
                                 allowed = AskForPassword(newItem)
                             End If
 
-                            If passwordTime < "" Then
+                            If GlobalVars.AuthMethod < "" Then
                                 passwordOk = False
                             End If
 
                             askUser = False
-                            passwordEntered = False
+                            GlobalVars.PasswordAccepted = False
                         End If
 
                         If Not allowed And askUser Then
@@ -375,7 +375,7 @@ nextt:
                 Finally
                     NamedPipe.FlushFileBuffers(pipeHandle)
 
-                    If genEventLogs Then
+                    If GlobalVars.IsDisabling Then
                         NamedPipe.CloseHandle(pipeHandle)
                     End If
 
@@ -442,7 +442,7 @@ nextt:
             End If
 
             If item.IsJava Then
-                If blockJava Then
+                If GlobalVars.Java Then
                     Console.WriteLine("" & item.ProcessPath)
                     Return
                 End If
@@ -464,14 +464,14 @@ nextt:
                 Return
             End If
 
-            If trustProgramFiles And item.IsProgramFilesProcess Then
+            If GlobalVars.EnableProgramFilesWhitelist And item.IsProgramFilesProcess Then
                 NameManager.AddToWhitelist(item)
                 allowed = True
                 Console.WriteLine("" & item.ProcessPath)
                 Return
             End If
 
-            If curMode = VSMode.SmartOFF AndAlso (Not blockUserFolders Or Not IsItemInProgramRoamingOrAppData(item)) Then
+            If curMode = VSMode.SmartOFF AndAlso (Not GlobalVars.SmartModeIsDisabled Or Not IsItemInProgramRoamingOrAppData(item)) Then
                 NameManager.AddToWhitelist(item)
                 allowed = True
                 Console.WriteLine("" & item.ProcessPath)
@@ -498,10 +498,10 @@ nextt:
                 parentId = -1
             End If
 
-            If trustSigners Then
-                lastSigner = Utilities.VerifyDigitalSignature(item.ProcessPath)
+            If GlobalVars.EnableSmartWhitelist Then
+                GlobalVars.PrevProcPath = Utilities.VerifyDigitalSignature(item.ProcessPath)
 
-                If Not lastSigner = Nothing And trustedSigners.Contains(lastSigner) Then
+                If Not GlobalVars.PrevProcPath = Nothing And GlobalVars.WhitelistedDirectories.Contains(GlobalVars.PrevProcPath) Then
                     NameManager.AddToWhitelist(item)
                     allowed = True
                     Console.WriteLine("" & item.ProcessPath)
@@ -590,7 +590,7 @@ end1:
     End Function
 
     Private Function IsSystemProcessAllowed(ByVal item As ProcessItem) As Boolean
-        If Not (trustWindows And item.IsSystem32Process) Then
+        If Not (GlobalVars.EnableSystemProcessRestrictions And item.IsSystem32Process) Then
             Return False
         End If
 
@@ -598,27 +598,27 @@ end1:
             Return True
         End If
 
-        If item.IsWScript And blockWScript Then
+        If item.IsWScript And GlobalVars.Windows_Script_Host Then
             Return False
         End If
 
-        If item.IsCScript And blockCScript Then
+        If item.IsCScript And GlobalVars.Windows_Script_Host2 Then
             Return False
         End If
 
-        If item.IsRundll32 And blockRundll32 Then
+        If item.IsRundll32 And GlobalVars.rundll32 Then
             Return False
         End If
 
-        If item.IsCopy And blockCopy Then
+        If item.IsCopy And GlobalVars.copy Then
             Return False
         End If
 
-        If item.IsCmd And blockCmd Then
+        If item.IsCmd And GlobalVars.Cmd Then
             Return False
         End If
 
-        If item.IsPowerShell And blockPowerShell Then
+        If item.IsPowerShell And GlobalVars.PowerShell Then
             Return False
         End If
 
@@ -630,15 +630,15 @@ end1:
             Return False
         End If
 
-        If item.IsRegEdit And blockRegEdit Then
+        If item.IsRegEdit And GlobalVars.RegistryEditor Then
             Return False
         End If
 
-        If item.IsRegSvr And blockRegSvr Then
+        If item.IsRegSvr And GlobalVars.RegistrySevice Then
             Return False
         End If
 
-        If item.IsJava And blockJava Then
+        If item.IsJava And GlobalVars.Java Then
             Return False
         End If
 
@@ -908,11 +908,11 @@ end1:
 
                 parentPath = Process.GetProcessById(parentId).MainModule.FileName.ToLower
 
-                If trustProgramFiles AndAlso parentPath.StartsWith(System.Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).ToLower) Then
+                If GlobalVars.EnableProgramFilesWhitelist AndAlso parentPath.StartsWith(System.Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).ToLower) Then
                     AlertOnly = True
                 End If
 
-                If trustWindows AndAlso (parentPath.StartsWith("c:") Or parentPath.StartsWith("") Or parentPath.StartsWith("d:") Or parentPath.StartsWith("e:") Or parentPath.StartsWith("f:") Or parentPath.StartsWith("g:") Or parentPath.StartsWith("h:") Or parentPath.StartsWith("i:") Or parentPath.StartsWith("j:") Or parentPath.StartsWith("k:") Or parentPath.StartsWith("l:")) Then
+                If GlobalVars.EnableSystemProcessRestrictions AndAlso (parentPath.StartsWith("c:") Or parentPath.StartsWith("") Or parentPath.StartsWith("d:") Or parentPath.StartsWith("e:") Or parentPath.StartsWith("f:") Or parentPath.StartsWith("g:") Or parentPath.StartsWith("h:") Or parentPath.StartsWith("i:") Or parentPath.StartsWith("j:") Or parentPath.StartsWith("k:") Or parentPath.StartsWith("l:")) Then
                     AlertOnly = True
                 End If
             End If
@@ -927,7 +927,7 @@ end1:
             Using a As New Password("")
                 a.ShowDialog()
 
-                If passwordEntered = True Then
+                If GlobalVars.PasswordAccepted = True Then
                     passwordOk = True
 
                     Return True
@@ -1094,7 +1094,7 @@ end1:
 
             If Not allowed AndAlso (curMode = VSMode.SmartON Or curMode = VSMode.AlwaysON) Then
                 If Not item.ProcessPath.Contains("") Or item.ProcessPath.Contains("") Then
-                    If blockCmd Then
+                    If GlobalVars.Cmd Then
                         allowed = False
                     Else
                         allowed = True
@@ -1127,7 +1127,7 @@ end1:
             End If
         End If
 
-        If (trustWindows And Not allowed And Not item.ProcessPath.Contains("")) AndAlso (item.ProcessPath.StartsWith("") Or
+        If (GlobalVars.EnableSystemProcessRestrictions And Not allowed And Not item.ProcessPath.Contains("")) AndAlso (item.ProcessPath.StartsWith("") Or
                 item.ProcessPath.StartsWith("") Or
                 item.ProcessPath.StartsWith("") Or
                 item.ProcessPath.StartsWith("") Or
@@ -1146,43 +1146,43 @@ end1:
                     allowed = True
                 End If
 
-                If blockWScript And item.ProcessPath.Contains("") Then
+                If GlobalVars.Windows_Script_Host And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
-                If blockCScript And item.ProcessPath.Contains("") Then
+                If GlobalVars.Windows_Script_Host2 And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
-                If blockCopy And item.ProcessPath.Contains("") Then
+                If GlobalVars.copy And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
-                If blockCopy And item.ProcessPath.Contains("") Then
+                If GlobalVars.copy And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
-                If blockCmd And item.ProcessPath.Contains("") Then
+                If GlobalVars.Cmd And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
-                If blockPowerShell And item.ProcessPath.Contains("") Then
+                If GlobalVars.PowerShell And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
-                If blockPowerShell And item.ProcessPath.Contains("") Then
+                If GlobalVars.PowerShell And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
-                If blockRegEdit And item.ProcessPath.Contains("") Then
+                If GlobalVars.RegistryEditor And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
-                If blockRegEdit And item.ProcessPath.Contains("") Then
+                If GlobalVars.RegistryEditor And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
-                If blockRegSvr And item.ProcessPath.Contains("") Then
+                If GlobalVars.RegistrySevice And item.ProcessPath.Contains("") Then
                     allowed = False
                 End If
 
@@ -1196,7 +1196,7 @@ end1:
             End If
         End If
 
-        If adminPassword <> Nothing AndAlso (item.ProcessName = "" Or
+        If GlobalVars.authResult <> Nothing AndAlso (item.ProcessName = "" Or
                 item.ProcessName = "" Or
                 item.ProcessName = "" Or
                 item.ProcessName = "" Or

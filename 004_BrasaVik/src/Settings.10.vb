@@ -166,7 +166,7 @@ Partial Public Class Settings
     End Sub
 
     Private Sub returnUsingEvents(ByVal m As Object, ByVal o As KeyEventArgs) Handles _
-        Me.Paint, Me.Activated, Me.FormClosing, Me.MouseDown
+        RegistrationBox.KeyDown
         If o.KeyCode = Keys.Enter And RegistrationBox.Text.Length = 29 And RegistrationBox.Text.Contains("-") Then
 
             'pass message & process regkey
@@ -175,7 +175,7 @@ Partial Public Class Settings
         End If
     End Sub
 
-    Private Sub _return(ByVal m As Object, ByVal o As KeyEventArgs) Handles MyBase.Load, Me.MouseMove
+    Private Sub _return(ByVal m As Object, ByVal o As KeyEventArgs) Handles RegistrationKeyBox.KeyDown
         If o.KeyCode = Keys.Enter Then
 
             'pass message & process regkey

@@ -1,7 +1,14 @@
 Partial Class Settings
     Inherits System.Windows.Forms.Form
 
-    Private QuarantineEntry As DataGridView.HitTestInfo
+    Private Property QuarantineEntry As DataGridView.HitTestInfo
+        Get
+            Return hti
+        End Get
+        Set(value As DataGridView.HitTestInfo)
+            hti = value
+        End Set
+    End Property
 
     Private Sub Quarantine_moveitemtooriginal(sender As Object, e As EventArgs)
         Try

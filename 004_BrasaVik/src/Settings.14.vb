@@ -186,7 +186,7 @@ Partial Public Class Settings
         End If
     End Sub
 
-    Private Sub ProcessGrid_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.Shown, Me.MouseUp
+    Private Sub ProcessGrid_KeyDown(sender As Object, e As KeyEventArgs) Handles ProcessGrid.KeyDown
         'DELETE WHITELIST ITEM
         Try
             If e.KeyValue = Keys.Delete Then

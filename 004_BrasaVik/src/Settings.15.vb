@@ -84,7 +84,7 @@ Partial Public Class Settings
 
 					Button_ReInit.Visible = False
 
-					CommonDb.DeleteSnapshots(WindowsIdentity.GetCurrent.User.ToString())
+					CommonDb.DeleteSnapshots(CurrentUserSid())
 
 					Log.Rows.Clear()
 

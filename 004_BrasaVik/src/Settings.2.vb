@@ -44,7 +44,7 @@ Partial Public Class Settings
 
     End Sub
 
-    Private Sub Restorepage(sender As Object, e As EventArgs) Handles MyBase.Paint, Me.Activated
+    Private Sub Restorepage(sender As Object, e As EventArgs) Handles Me.Shown
 
         If FormIsAdmin = True Then
             Return
@@ -92,7 +92,7 @@ Partial Public Class Settings
 
     End Sub
 
-    Private Sub Formclosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub Settings_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
         Try
 

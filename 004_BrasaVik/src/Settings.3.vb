@@ -1,7 +1,7 @@
 Partial Public Class Settings
     Inherits System.Windows.Forms.Form
 
-    Private Sub Settings_Load(sender As Object, e As EventArgs) Handles MyBase.Load, Me.MouseMove
+    Private Sub Settings_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Opacity = 0 'This is the line that sets the opacity at 0% (invisible)
             Dim FormLocationDivision As Integer = (HeaderTopbar.Top - 40) / 2

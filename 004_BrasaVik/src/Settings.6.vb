@@ -17,7 +17,7 @@ Partial Public Class Settings
             If mResult = DialogResult.Yes Then
                 Dim dbresult As DialogResult = MessageBox.Show(StringVault.GetString("", 8), StringVault.GetString("", 2), MessageBoxButtons.YesNo)
                 If dbresult = DialogResult.Yes Then
-                    UserDatabase.ClearUserLogs(WindowsIdentity.GetCurrent().User.ToString())
+                    UserDatabase.ClearUserLogs(CurrentUserSid())
                 End If
                 _Main.OpenMiniPrompt(StringVault.GetString("", 4), Nothing, 0, False)
 
@@ -40,7 +40,7 @@ Partial Public Class Settings
 
                 UserLogGrid().Rows.Clear()
 
-                For Each lg As UserLogItem In UserDatabase.GetUserLogs(WindowsIdentity.GetCurrent().User.ToString())
+                For Each lg As UserLogItem In UserDatabase.GetUserLogs(CurrentUserSid())
                     UserLogGrid().Rows.Add(lg.DateTime, lg.Action, lg.Process, lg.Path, lg.Hash)
                 Next
                 UserLogGrid().Sort(UserLogGrid().Columns(0), System.ComponentModel.ListSortDirection.Descending)

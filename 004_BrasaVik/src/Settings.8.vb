@@ -291,7 +291,7 @@ Partial Public Class Settings
 
         dgUserLog.Rows.Clear()
 
-        For Each item As UserLogItem In GetUserLog(WindowsIdentity.GetCurrent().User.ToString())
+        For Each item As UserLogItem In UserDatabase.GetUserLogs(CurrentUserSid())
             dgUserLog.Rows.Add(item.DateTime, item.Action, item.Process, item.Path, item.Hash)
         Next
 

@@ -50,7 +50,7 @@ Partial Public Class Settings
 
         dgvMonitor.Rows.Clear()
 
-        For Each OM As UserLogItem In UserLog.GetEntries(WindowsIdentity.GetCurrent().User.ToString)
+        For Each OM As UserLogItem In UserLog.GetEntries(CurrentUserSid())
             dgvMonitor.Rows.Add(OM.DateTime, OM.Process, OM.Path, OM.Hash)
         Next
 

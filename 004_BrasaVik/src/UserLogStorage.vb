@@ -127,4 +127,14 @@ Public Class UserLogStorage
         Return result
     End Function
 
+    Public Sub ClearUserLog(sid__1 As String)
+        Using con As SQLiteConnection = Storage.GetConnection(dbfile)
+            Using command As SQLiteCommand = New SQLiteCommand(con)
+                command.CommandText = String.Format(CultureInfo.InvariantCulture, "DELETE FROM {0} WHERE {1}=@{1}", Storage.UserLogTableName, Storage.SidColumnName)
+                Storage.SetStringTypeCommandParameters(command, Storage.SidColumnName, sid__1)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
 End Class

@@ -18,7 +18,7 @@ Partial Public Class UserPrompt
     Private isTrustedFile As Boolean
     Private isInstallerControl As Boolean
 
-    Private Shared Function IsInstallerFile(ByVal filePath As String) As Boolean
+    Friend Shared Function IsInstallerFile(ByVal filePath As String) As Boolean
         If Not File.Exists(filePath) Then
             Return False
         Else
@@ -54,7 +54,7 @@ Partial Public Class UserPrompt
                         LblThreatLevel.Text = localstrings._4
                         LblThreatConfidence.Text = localstrings._2
                         ProcessNameLbl.Text = newProcess.ProcessName.ToUpper()
-                        ShowPromptWithoutScan()
+                        ShowUserPromptWithoutVTResults()
                     Else
                         PictureBox1.BackgroundImage = My.Resources.History
                         VTResultsLbl.Text = localstrings._7
@@ -80,7 +80,7 @@ Partial Public Class UserPrompt
                         LblThreatLevel.Text = localstrings._6
                         LblThreatConfidence.Text = localstrings._4
                         ProcessNameLbl.Text = newProcess.ProcessName.ToUpper()
-                        ShowPromptWithoutScan()
+                        ShowUserPromptWithoutVTResults()
                     Else
                         PictureBox1.BackgroundImage = My.Resources.History
                         VTResultsLbl.Text = localstrings._1
@@ -98,7 +98,7 @@ Partial Public Class UserPrompt
             Else
                 Global.BrasaVik.My.Settings.PromptSelection = -1
                 Me.DialogResult = DialogResult.Cancel
-                ClosePrompt()
+                CloseUserPrompt()
             End If
         Catch ex As Exception
             DeveloperLog.LogError(localstrings._5 & ex.Message & localstrings._0 & ex.StackTrace)

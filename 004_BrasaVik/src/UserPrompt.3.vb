@@ -50,11 +50,11 @@ Partial Public Class UserPrompt
 
     End Sub
 
-    Private Sub ShowUserPrompt()
+    Private Sub PlaceUserPrompt()
         Opacity = 0
 
         If _promptMode = 0 AndAlso (_autoAllow And _scanMode = VSMode.ScanAllow) Then
-            AllowExecution()
+            AllowProcess()
             Return
         End If
 
@@ -165,7 +165,7 @@ Partial Public Class UserPrompt
 
             If _promptMode = 0 AndAlso (_autoAllow And _scanMode = VSMode.ScanAllow) Then
 
-                AllowExecution()
+                AllowProcess()
 
                 Return
             End If

@@ -7,7 +7,6 @@ Partial Public Class UserPrompt
     Private abilitiesDisabled As Boolean
     Private mode As VSMode
     Private userDeniedCount, userAllowedCount As Integer
-    Private scanResults As Report
     Private withFileWhitelist As Boolean
     Private withoutLimit As Boolean
     Private withSimilarityMatch As Boolean
@@ -36,6 +35,7 @@ Partial Public Class UserPrompt
             Dim xAxis As Integer = workingArea.Width - Width
             Dim yAxis As Integer = workingArea.Height - Height
             Me.Location = New Point(xAxis, yAxis)
+            PlaceUserPrompt()
 
 
             If newProcess.ProcessPath.StartsWith("\\?\") Then
@@ -179,20 +179,12 @@ Partial Public Class UserPrompt
 
     End Sub
 
-    Private Sub DenyButton_Click(sender As Object, e As EventArgs)
-        allows = False
-        isZeroDay = False
-        Settings.LastPromptResult = -1
-        DialogResult = DialogResult.Cancel
-        ClosePrompt()
-    End Sub
-
     Private Sub AllowButton_Click(sender As Object, e As EventArgs)
         AllowProcess()
     End Sub
 
-    Private Sub BlockButton_Click(sender As Object, e As EventArgs)
-        BlockProcess()
+    Private Sub BlockProcess()
+        BlockButton_Click(Nothing, EventArgs.Empty)
     End Sub
 
     Private Sub ConfirmButton_Click(sender As Object, e As EventArgs)
@@ -205,7 +197,7 @@ Partial Public Class UserPrompt
         End If
     End Sub
 
-    Private Sub ConfirmLink_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles Me.FormClosing, MyBase.Load
+    Private Sub ConfirmLink_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
         If MessageBox.Show("", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
             If withSimilarityMatch Then
                 BlockProcess()

@@ -143,27 +143,27 @@ ProceedQuick:
             ExclusionItems.Clear()
             SelectedUserLogItemIndex = -1
 
-            If newProcess.IsWScript And WinLaunch_Block_Wscript Then
+            If newProcess.IsWScript And GlobalVars.Windows_Script_Host Then
                 Exit Sub
             End If
 
-            If newProcess.IsCScript And WinLaunch_Block_cScript Then
+            If newProcess.IsCScript And GlobalVars.Windows_Script_Host2 Then
                 Exit Sub
             End If
 
-            If newProcess.IsRundll32 And WinLaunch_Block_rundll Then
+            If newProcess.IsRundll32 And GlobalVars.rundll32 Then
                 Exit Sub
             End If
 
-            If newProcess.IsCopy And WinLaunch_Block_Copy Then
+            If newProcess.IsCopy And GlobalVars.copy Then
                 Exit Sub
             End If
 
-            If newProcess.IsCmd And WinLaunch_Block_Cmd Then
+            If newProcess.IsCmd And GlobalVars.Cmd Then
                 Exit Sub
             End If
 
-            If newProcess.IsPowerShell And WinLaunch_Block_Powershell Then
+            If newProcess.IsPowerShell And GlobalVars.PowerShell Then
                 Exit Sub
             End If
 
@@ -175,15 +175,15 @@ ProceedQuick:
                 Exit Sub
             End If
 
-            If newProcess.IsRegEdit And WinLaunch_Block_RegEdit Then
+            If newProcess.IsRegEdit And GlobalVars.RegistryEditor Then
                 Exit Sub
             End If
 
-            If newProcess.IsRegSvr And WinLaunch_Block_RegSvr Then
+            If newProcess.IsRegSvr And GlobalVars.RegistrySevice Then
                 Exit Sub
             End If
 
-            If newProcess.IsJava And WinLaunch_Block_Java Then
+            If newProcess.IsJava And GlobalVars.Java Then
                 Exit Sub
             End If
 
@@ -265,6 +265,9 @@ ProceedQuick:
         Dim blockThread As Threading.Thread
         Try
             testRunning = False
+            allows = False
+            isZeroDay = False
+            Settings.LastPromptResult = -1
 
             DoAddUserLogItem(New UserLogItem(Date.Now, "", "", _
                                                       newProcess.ProcessName, newProcess.ProcessPath, newProcess.ProcessHash))

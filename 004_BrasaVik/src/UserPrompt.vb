@@ -26,6 +26,7 @@ Partial Public Class UserPrompt
 
     Public Sub New(_newProcess As ProcessItem, ByRef _allows As Boolean, ByVal _dropped As Boolean)
         InitializeComponent() 'Needed for the next statements to work (initialize components)
+        JoinControls()
 
         newProcess = _newProcess 'Passed from Main
         allows = _allows 'Only used for triggering prompt with "Deny" button selected by default
@@ -39,6 +40,7 @@ Partial Public Class UserPrompt
 
     Private Sub FormUserPrompt_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         Try
+            tmrCountdown.Dispose()
             _Main.RecentBlockedProcesses.Remove(newProcess)
             _Main.HideProgressBar()
         Catch ex As Exception
@@ -60,7 +62,7 @@ Partial Public Class UserPrompt
 
     Private Sub CloseForm()
         If userAllows = True Then
-            AllowProcess(newProcess)
+            AllowProcess()
         End If
         tmrCountdown.Dispose()
         Me.Close()

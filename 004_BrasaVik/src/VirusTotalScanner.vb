@@ -151,7 +151,7 @@ Public Class VirusTotalScanner
         Return False
     End Function
 
-    Public Function GetReport(hash As String) As Boolean
+    Public Function GetReport(apiKey As String, hash As String) As Boolean
         Try
             ServicePointManager.Expect100Continue = False
 
@@ -160,7 +160,7 @@ Public Class VirusTotalScanner
             request.UserAgent = "Virus Total"
             request.Method = "POST"
 
-            Dim requestContent As String = "resource=" + hash
+            Dim requestContent As String = "apikey=" + apiKey + "&resource=" + hash
             Dim requestStream As Stream = request.GetRequestStream()
             Dim textEncoding As New ASCIIEncoding
             Dim requestContentArray() As Byte = textEncoding.GetBytes(requestContent)

@@ -1,0 +1,73 @@
+Imports BrasaVik.VoodooTalk
+
+''' <summary>
+''' The program's own start (BrasaVik.exe: My.Application makes My.Forms.Main) under Xvfb, in a folder of its own,
+''' against the service stand-in. Windows are read and answered with xdotool.
+''' </summary>
+<Collection("Service")>
+Public Class StartTests
+
+    Private ReadOnly serviceFolder As String
+
+    Public Sub New(fixture As BrasaVikServiceFixture)
+        serviceFolder = fixture.Folder
+    End Sub
+
+    Private Shared Function Xdotool(arguments As String) As String
+        Using tool = Process.Start(New ProcessStartInfo("xdotool", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Dim output = tool.StandardOutput.ReadToEnd()
+            tool.WaitForExit()
+            Return output.Trim()
+        End Using
+    End Function
+
+    Private Shared Function StartProgram(folder As String) As Process
+        Dim info As New ProcessStartInfo("mono", "BrasaVik.exe") With {.UseShellExecute = False, .WorkingDirectory = folder}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(info)
+    End Function
+
+    <Fact>
+    Public Sub AFirstStartInstallsCpnAndExitsTheNextReachesTheExpiryCheck()
+        Dim folder = Path.Combine(Path.GetTempPath(), "brasavik-start-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        For Each file In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
+            If Not Path.GetFileName(file).StartsWith("xunit") Then IO.File.Copy(file, Path.Combine(folder, Path.GetFileName(file)))
+        Next
+        IO.File.WriteAllText(Path.Combine(serviceFolder, "state"), "cpn=False")
+        Try
+            ' First start: the service has no CPN yet; it is installed, a message says so and the program exits
+            Using program = StartProgram(folder)
+                Dim waited = 0
+                While Not program.WaitForExit(1000) AndAlso waited < 90
+                    Xdotool("key Escape")
+                    waited += 1
+                End While
+                Assert.True(program.HasExited)
+                Assert.Equal(255, program.ExitCode)
+            End Using
+            Using client As New BrasaVikClient()
+                Assert.True(client.IsCPNInstalled())
+            End Using
+
+            ' Second start: the start chain runs up to the hard expiry date, which shows "Verification Error"
+            Using program = StartProgram(folder)
+                Dim window = ""
+                For waited = 1 To 90
+                    window = Xdotool("search --name ""Verification Error""")
+                    If window <> "" OrElse program.WaitForExit(1000) Then Exit For
+                Next
+                Assert.NotEqual("", window)
+                Assert.False(program.HasExited)
+                For Each storageFile In {"VSSettings", "lb", "lc", "ld", "le"}
+                    Assert.True(IO.File.Exists(Path.Combine(folder, storageFile)), storageFile)
+                Next
+                Xdotool("key Escape")
+                Assert.True(program.WaitForExit(30000))
+                Assert.Equal(255, program.ExitCode)
+            End Using
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+End Class
