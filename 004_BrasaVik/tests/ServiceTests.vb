@@ -14,7 +14,8 @@ Public Class BrasaVikServiceFixture
     Public Sub New()
         Directory.CreateDirectory(Folder)
         Dim exe = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/BrasaVikService/bin/Debug/net48/BrasaVikService.exe"))
-        service = Process.Start(New ProcessStartInfo("mono", """" & exe & """ """ & Folder & """") With {.UseShellExecute = False})
+        Dim address = New BrasaVikClient().Endpoint.Address.Uri.ToString()
+        service = Process.Start(New ProcessStartInfo("mono", """" & exe & """ """ & Folder & """ " & address) With {.UseShellExecute = False})
         Try
             Using sc As New ServiceController("")
                 sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30))
@@ -32,9 +33,12 @@ Public Class BrasaVikServiceFixture
     End Sub
 End Class
 
+''' <summary>
+''' The tests that need the service stand-in, the running Main form, or both.
+''' </summary>
 <CollectionDefinition("Service")>
 Public Class ServiceCollection
-    Implements ICollectionFixture(Of BrasaVikServiceFixture)
+    Implements ICollectionFixture(Of BrasaVikServiceFixture), ICollectionFixture(Of MainFormFixture)
 End Class
 
 ''' <summary>

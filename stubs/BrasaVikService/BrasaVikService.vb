@@ -10,7 +10,7 @@
 '   TakeSnapshot               writes "sha256  path" of each program file in /usr/bin (this machine's program folder,
 '                              symbolic links left out) to the file "snapshot"
 ' The state file "state" and the "snapshot" file are kept in the folder given as first argument (default: beside the exe).
-' Start: mono BrasaVikService.exe [folder]; it runs until killed.
+' Start: mono BrasaVikService.exe [folder [address]]; it runs until killed.
 Imports System.IO
 Imports System.Security.Cryptography
 Imports System.ServiceModel
@@ -20,7 +20,8 @@ Module Program
 
     Sub Main(args As String())
         StateFolder = If(args.Length > 0, args(0), AppDomain.CurrentDomain.BaseDirectory)
-        Using host As New ServiceHost(GetType(Service), New Uri("http://127.0.0.1:8733/BrasaVikService"))
+        Dim address = If(args.Length > 1, args(1), "http://127.0.0.1:8733/BrasaVikService")
+        Using host As New ServiceHost(GetType(Service), New Uri(address))
             host.AddServiceEndpoint(GetType(IBrasaVik), New BasicHttpBinding(), "")
             host.Open()
             Console.WriteLine("BrasaVikService stand-in listening on " & host.BaseAddresses(0).ToString())
