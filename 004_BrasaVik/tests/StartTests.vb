@@ -13,14 +13,6 @@ Public Class StartTests
         serviceFolder = fixture.Folder
     End Sub
 
-    Private Shared Function Xdotool(arguments As String) As String
-        Using tool = Process.Start(New ProcessStartInfo("xdotool", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-            Dim output = tool.StandardOutput.ReadToEnd()
-            tool.WaitForExit()
-            Return output.Trim()
-        End Using
-    End Function
-
     Private Shared Function StartProgram(folder As String) As Process
         Dim info As New ProcessStartInfo("mono", "BrasaVik.exe") With {.UseShellExecute = False, .WorkingDirectory = folder}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
@@ -40,7 +32,7 @@ Public Class StartTests
             Using program = StartProgram(folder)
                 Dim waited = 0
                 While Not program.WaitForExit(1000) AndAlso waited < 90
-                    Xdotool("key Escape")
+                    Xdo.Run("key Escape")
                     waited += 1
                 End While
                 Assert.True(program.HasExited)
@@ -54,7 +46,7 @@ Public Class StartTests
             Using program = StartProgram(folder)
                 Dim window = ""
                 For waited = 1 To 90
-                    window = Xdotool("search --name ""Verification Error""")
+                    window = Xdo.Run("search --name ""Verification Error""")
                     If window <> "" OrElse program.WaitForExit(1000) Then Exit For
                 Next
                 Assert.NotEqual("", window)
@@ -62,7 +54,7 @@ Public Class StartTests
                 For Each storageFile In {"VSSettings", "lb", "lc", "ld", "le"}
                     Assert.True(IO.File.Exists(Path.Combine(folder, storageFile)), storageFile)
                 Next
-                Xdotool("key Escape")
+                Xdo.Run("key Escape")
                 Assert.True(program.WaitForExit(30000))
                 Assert.Equal(255, program.ExitCode)
             End Using

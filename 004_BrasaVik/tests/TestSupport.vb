@@ -28,3 +28,36 @@ Public Class MainFormFixture
         Form.TrayIcon.Visible = False
     End Sub
 End Class
+
+''' <summary>
+''' xdotool on the tests' X display (the tests run under Xvfb): reads windows and answers them.
+''' </summary>
+Public NotInheritable Class Xdo
+
+    Public Shared Function Run(arguments As String) As String
+        Using tool = Process.Start(New ProcessStartInfo("xdotool", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Dim output = tool.StandardOutput.ReadToEnd()
+            tool.WaitForExit()
+            Return output.Trim()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Runs the action while every window that comes up (a modal dialog would block the test) is answered with the key.
+    ''' </summary>
+    Public Shared Sub Answering(key As String, action As Action)
+        Dim done As New Threading.ManualResetEvent(False)
+        Dim answerer As New Threading.Thread(Sub()
+                                                 While Not done.WaitOne(500)
+                                                     Run("key " & key)
+                                                 End While
+                                             End Sub)
+        answerer.Start()
+        Try
+            action()
+        Finally
+            done.Set()
+            answerer.Join()
+        End Try
+    End Sub
+End Class
