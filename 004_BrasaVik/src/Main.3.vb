@@ -14,7 +14,7 @@ Partial Public Class Main
     Private ShieldModeName As String
     Private refreshTimer As System.Timers.Timer
 
-    Private Sub Form_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.FormClosing, MyBase.Load
+    Private Sub Form_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'set program priority
         Process.GetCurrentProcess.PriorityClass = ProcessPriorityClass.RealTime
@@ -181,6 +181,8 @@ Partial Public Class Main
             Finally
                 g.Dispose()
             End Try
+
+            WatchStartMenuFolders()
 
         Catch ex As Exception
             DeveloperLog.LogError("Unable to initialize Shield GUI" & ex.Message & " " & ex.StackTrace)

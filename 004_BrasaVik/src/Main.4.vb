@@ -230,7 +230,7 @@ Partial Public Class Main
     ''' <summary>
     ''' BRASAVIK 2.0 BACKGROUNDWORKER
     ''' </summary>
-    Private Sub VS_BGW_DoWork(sender As Object, e As EventArgs) Handles Me.FormClosing, MyBase.Load
+    Private Sub VS_BGW_DoWork(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' Get the Current Time of the PC with UTC Procedure
         Dim nowTime As DateTime = TimeZoneInfo.ConvertTimeToUtc(DateTime.Now)

@@ -69,6 +69,7 @@ Partial Public Class Main
         '
         Me.TrayContextMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.pi, Me.pj, Me.pk, Me.pl, Me.pm, Me.pn, Me.po, Me.pp, Me.pq, Me.pr, Me.ps, Me.pt, Me.pu, Me.pv})
         AddHandler Me.TrayContextMenu.Opening, AddressOf FormClosing1
+        AddHandler Me.TrayContextMenu.Closed, Sub() gb = False
         Me.pi.Text = ""
         Me.msVSStatus = Me.pi
         Me.pj.Text = "Options"

@@ -4,13 +4,20 @@ Partial Public Class Main
     Inherits System.Windows.Forms.Form
 
     ' State of the tray menu, the shield and the timers (Main.7)
-    Private eh, eo, fr, fy, ey, ex, fc, fe As Boolean
-    Private dq As String = ""
-    Private dx, dw, dm, eu, ff As Integer
-    Private fb As Integer = 60
-    Private fd As Long
+    Friend eh, eo, fr, fy, ey, ex, fc, fe As Boolean
+    Friend dx, dw, dm, eu, ff As Integer
+    Friend fb As Integer = 60
+    Friend fd As Long
+
+    ' The password that locks the settings (the settings window sets it)
+    Private ReadOnly Property dq As String
+        Get
+            Return SharedLogic.AdministrationLockSettingsPassword
+        End Get
+    End Property
+
     Private ee As New List(Of String)
-    Private ix, iy As New List(Of String)
+    Friend ix, iy As New List(Of String)
 
     ' A popup (settings, user prompt) is open
     Private Property gb As Boolean
@@ -161,5 +168,4 @@ Partial Public Class Main
     Private Sub UpdateCheck_Click(sender As Object, e As EventArgs) Handles pu.Click
         UpdateCheck()
     End Sub
-
 End Class

@@ -127,7 +127,8 @@ Public Module MainGlobals
 
     ' Web addresses and requests (Utilities)
     Public Const VIRUS_TOTAL_HOME As String = "https://www.virustotal.com/"
-    Public Const HTTP_GOOGLE As String = "http://www.google.com/"
+    ' The internet check and the licence server are settings (App.config): here both point at the licence stand-in
+    Public ReadOnly HTTP_GOOGLE As String = Configuration.ConfigurationManager.AppSettings("InternetCheckAddress")
     Public Const HTTP_REQUEST_POST As String = "POST"
     Public Const HTTP_CONTENT_TYPE_NAME As String = "Content-Type"
     Public Const HTTP_CONTENT_TYPE As String = "application/x-www-form-urlencoded"
@@ -135,7 +136,7 @@ Public Module MainGlobals
     Public Const UNCPATHPREFIXLONG As String = "\\?\UNC\"
 
     ' Registration (Utilities)
-    Public Const REGISTRATION_SCRIPT_LOCATION As String = "https://www.product.example/REGISTRATION_SCRIPT_LOCATION"
+    Public ReadOnly REGISTRATION_SCRIPT_LOCATION As String = Configuration.ConfigurationManager.AppSettings("RegistrationAddress")
     Public Const WHITE_KNIGHT_REGISTRATION_QUERY As String = "email={0}&regcode={1}&fingerprint={2}&ukey={3}&pid={4}&os={5}"
     Public Const WHITE_KNIGHT_REGISTRATION_VALID As String = "VALID"
     Public Const NONE As String = "NONE"

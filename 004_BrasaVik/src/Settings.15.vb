@@ -78,7 +78,7 @@ Partial Public Class Settings
 	End Sub
 	Private Sub DelSnp()
 		Try
-			If Log.Rows.Count > 0 Then
+			If Allowed.Rows.Count > 0 Then
 				If MessageBox.Show(My.Strings.DoYouWantToDeleteAllSnapshots, My.Strings.DoYouWantToDeleteAllSnapshots, _
 							MessageBoxButtons.YesNo) = DialogResult.Yes Then
 
@@ -86,7 +86,7 @@ Partial Public Class Settings
 
 					CommonDb.DeleteSnapshots(CurrentUserSid())
 
-					Log.Rows.Clear()
+					Allowed.Rows.Clear()
 
 					Button_Update.Visible = False
 

@@ -3,6 +3,7 @@ Partial Public Class Settings
 
 #Region "Load Settings"
     Public Sub LoadSettings()
+        LoadOptions()
         Try
             Dim RegistryValue As Object = My.Computer.Registry.GetValue(s61, s1, Nothing)
             ' Load Suspect Behavior Guard

@@ -403,14 +403,19 @@ Partial Public Class Settings
     Private ReadOnly LoadFeedbackPanel As Action = Sub() Panel8LoadData()
 
     ''' <summary>
-    ''' Fills the quarantine grid with the current user's quarantined files.
+    ''' Fills the quarantine grid with the current user's quarantined files. The quarantine storage's SQL is hidden:
+    ''' where its read fails, the failure is logged as the page's other handlers log theirs.
     ''' </summary>
     Private Sub RefreshList()
-        dgvQuarantinedFiles.Rows.Clear()
-        For Each item As UserLogItem In _Main.quarantineStorage.GetQuarantineLog(CurrentUserSid())
-            dgvQuarantinedFiles.Rows.Add(item.DateTime, item.Process, item.Path, item.Hash)
-        Next
-        dgvQuarantinedFiles.ClearSelection()
+        Try
+            dgvQuarantinedFiles.Rows.Clear()
+            For Each item As UserLogItem In _Main.quarantineStorage.GetQuarantineLog(CurrentUserSid())
+                dgvQuarantinedFiles.Rows.Add(item.DateTime, item.Process, item.Path, item.Hash)
+            Next
+            dgvQuarantinedFiles.ClearSelection()
+        Catch ex As Exception
+            DeveloperLog.LogError("Quarantine list failed: " & ex.Message & "@" & ex.StackTrace)
+        End Try
     End Sub
 
     Private Sub ResetTabColors()
@@ -434,6 +439,19 @@ Partial Public Class Settings
     Private ReadOnly RefreshScanOptions As Action = Sub() Refresh()
     Private ReadOnly RefreshOptionStates As Action = Sub() Refresh()
     Private ReadOnly UndoSettingChanges As Action = Sub() LoadSettings()
+
+    ''' <summary>
+    ''' The options that SaveSettings stored in VSSettings, read back into the option controls of the same names.
+    ''' </summary>
+    Private Sub LoadOptions()
+        SharedLogic.LoadSettings()
+        For Each f In GetType(SharedLogic).GetFields()
+            Dim control = GetType(Settings).GetField(f.Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)?.GetValue(Me)
+            If TypeOf control Is CheckBox Then CType(control, CheckBox).Checked = f.GetValue(Nothing)
+            If TypeOf control Is TextBox Then CType(control, TextBox).Text = f.GetValue(Nothing)
+            If TypeOf control Is NumericUpDown AndAlso f.Name <> NameOf(SharedLogic.LimitSandBoxingConnectionAllocation) Then CType(control, NumericUpDown).Value = f.GetValue(Nothing)
+        Next
+    End Sub
 
     Private Sub RestoreDefaults()
         BackColor = ColorTranslator.FromHtml(Globals.BackColor)
@@ -513,7 +531,7 @@ Partial Public Class Settings
     End Function
 
     Private Shared Function RunningMain() As Main
-        Return Application.OpenForms.OfType(Of Main)().First()
+        Return MainModule.Default.GetMain()
     End Function
 
     Public Shared Sub AddToSnapshot(item As ProcessItem)

@@ -267,6 +267,16 @@ Public NotInheritable Class SharedLogic
             VSSettings.StringItem(f.Name) = Convert.ToString(f.GetValue(Nothing), Globalization.CultureInfo.InvariantCulture)
         Next
     End Sub
+
+    ''' <summary>
+    ''' Reads back every option that VSSettings holds under its name.
+    ''' </summary>
+    Public Shared Sub LoadSettings()
+        For Each f In GetType(SharedLogic).GetFields()
+            Dim value = VSSettings.StringItem(f.Name)
+            If value <> "" Then f.SetValue(Nothing, Convert.ChangeType(value, f.FieldType, Globalization.CultureInfo.InvariantCulture))
+        Next
+    End Sub
 End Class
 
 ''' <summary>

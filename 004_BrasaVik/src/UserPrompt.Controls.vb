@@ -47,6 +47,7 @@ Partial Public Class UserPrompt
         AddHandler PromptDetailsUrl.LinkClicked, AddressOf ConfirmLink_LinkClicked
         AddHandler PromptDetailsUrlAddress.LinkClicked, AddressOf Label_Malicious_LinkClicked
         AddHandler tb_Filename_Hash.Click, AddressOf linkLabelVirusTotal_LinkClicked
+        AddHandler tb_Filename_Hash.Click, AddressOf Label_FileHash_Click
         AddHandler tb_FilePath.Click, AddressOf LinkLabelFindBestAlternative_LinkClicked
         AddHandler tb_Website.Click, AddressOf LinkLabelGoToWebsite_LinkClicked
         AddHandler FileBadge6.MouseDown, AddressOf PictureBox_Close_MouseDown

@@ -85,7 +85,7 @@ Public Class VirusTotalScanner
 
             ServicePointManager.Expect100Continue = False
 
-            Dim request As HttpWebRequest = WebRequest.Create("https://www.virustotal.com/vtapi/v2/file/scan")
+            Dim request As HttpWebRequest = WebRequest.Create(My.Settings.VirusTotalUrl & "/vtapi/v2/file/scan")
             Dim boundary = "----------" + DateTime.Now.Ticks.ToString() + "x"
             request.ContentType = "multipart/form-data; boundary=" + boundary
             request.UserAgent = "Virus Total"
@@ -155,7 +155,7 @@ Public Class VirusTotalScanner
         Try
             ServicePointManager.Expect100Continue = False
 
-            Dim request As HttpWebRequest = WebRequest.Create("https://www.virustotal.com/vtapi/v2/file/report")
+            Dim request As HttpWebRequest = WebRequest.Create(My.Settings.VirusTotalUrl & "/vtapi/v2/file/report")
             request.ContentType = "application/x-www-form-urlencoded"
             request.UserAgent = "Virus Total"
             request.Method = "POST"

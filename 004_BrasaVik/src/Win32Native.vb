@@ -9,11 +9,11 @@ Public NotInheritable Class Win32Native
 
     Public NotInheritable Class NativeMethods
         <DllImport("advapi32.dll", SetLastError:=True)>
-        Public Shared Function OpenProcessToken(processHandle As IntPtr, desiredAccess As UInteger, ByRef tokenHandle As SafeTokenHandle) As Boolean
+        Public Shared Function OpenProcessToken(processHandle As IntPtr, desiredAccess As UInteger, <Out> ByRef tokenHandle As SafeTokenHandle) As Boolean
         End Function
 
         <DllImport("advapi32.dll", SetLastError:=True)>
-        Public Shared Function DuplicateTokenEx(existingToken As SafeTokenHandle, desiredAccess As UInteger, tokenAttributes As IntPtr, impersonationLevel As SECURITY_IMPERSONATION_LEVEL, tokenType As TOKEN_TYPE, ByRef newToken As SafeTokenHandle) As Boolean
+        Public Shared Function DuplicateTokenEx(existingToken As SafeTokenHandle, desiredAccess As UInteger, tokenAttributes As IntPtr, impersonationLevel As SECURITY_IMPERSONATION_LEVEL, tokenType As TOKEN_TYPE, <Out> ByRef newToken As SafeTokenHandle) As Boolean
         End Function
 
         <DllImport("advapi32.dll", SetLastError:=True)>

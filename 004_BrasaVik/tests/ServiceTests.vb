@@ -132,10 +132,10 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub TakeSnapshotListsTheProgramsWithTheirHashes()
+    Public Sub TakeSnapshotListsTheProgramsWithTheirSizes()
         Using client As New BrasaVikClient()
             client.TakeSnapshot()
         End Using
-        Assert.Contains(Sha256Hex("/usr/bin/env") & "  /usr/bin/env", IO.File.ReadAllLines(Path.Combine(folder, "snapshot")))
+        Assert.Contains(New FileInfo("/usr/bin/env").Length & "  /usr/bin/env", IO.File.ReadAllLines(Path.Combine(folder, "snapshot")))
     End Sub
 End Class

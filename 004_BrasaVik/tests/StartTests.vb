@@ -2,7 +2,7 @@ Imports BrasaVik.VoodooTalk
 
 ''' <summary>
 ''' The program's own start (BrasaVik.exe: My.Application makes My.Forms.Main) under Xvfb, in a folder of its own,
-''' against the service stand-in. Windows are read and answered with xdotool.
+''' against the service stand-in. Windows are read and answered with xdotool (keys go to the window under the pointer: it is put in the middle, where the dialogs are).
 ''' </summary>
 <Collection("Service")>
 Public Class StartTests
@@ -32,7 +32,7 @@ Public Class StartTests
             Using program = StartProgram(folder)
                 Dim waited = 0
                 While Not program.WaitForExit(1000) AndAlso waited < 90
-                    Xdo.Run("key Escape")
+                    Xdo.Run("mousemove --polar 0 0 key Escape")
                     waited += 1
                 End While
                 Assert.True(program.HasExited)
@@ -54,7 +54,7 @@ Public Class StartTests
                 For Each storageFile In {"VSSettings", "lb", "lc", "ld", "le"}
                     Assert.True(IO.File.Exists(Path.Combine(folder, storageFile)), storageFile)
                 Next
-                Xdo.Run("key Escape")
+                Xdo.Run("mousemove --polar 0 0 windowfocus " & window & " key Escape")
                 Assert.True(program.WaitForExit(30000))
                 Assert.Equal(255, program.ExitCode)
             End Using

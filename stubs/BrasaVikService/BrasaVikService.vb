@@ -7,7 +7,7 @@
 '   QuarantineFile             moves the file to the given destination
 '   IsCPNInstalled/InstallCPN  a flag "cpn" in the state file (not installed until InstallCPN)
 '   AutoStartWithWindows       a flag "autostart" in the state file
-'   TakeSnapshot               writes "sha256  path" of each program file in /usr/bin (this machine's program folder,
+'   TakeSnapshot               writes "size  path" of each program file in /usr/bin (this machine's program folder,
 '                              symbolic links left out) to the file "snapshot"
 ' The state file "state" and the "snapshot" file are kept in the folder given as first argument (default: beside the exe).
 ' Start: mono BrasaVikService.exe [folder [address]]; it runs until killed.
@@ -59,7 +59,7 @@ Public Class Service
 
     Public Sub TakeSnapshot() Implements IBrasaVik.TakeSnapshot
         Dim programs = Directory.GetFiles("/usr/bin").Where(Function(f) Not File.GetAttributes(f).HasFlag(FileAttributes.ReparsePoint))
-        File.WriteAllLines(Path.Combine(StateFolder, "snapshot"), programs.Select(Function(f) GetSHA256(f) & "  " & f))
+        File.WriteAllLines(Path.Combine(StateFolder, "snapshot"), programs.Select(Function(f) New FileInfo(f).Length & "  " & f))
     End Sub
 
     Public Function IsCPNInstalled() As Boolean Implements IBrasaVik.IsCPNInstalled

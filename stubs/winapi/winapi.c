@@ -191,7 +191,7 @@ DWORD GetWindowThreadProcessId(void *window, int *processId) { if (processId) *p
 typedef struct { DWORD cbSize; DWORD dwTime; } LASTINPUTINFO;
 BOOL GetLastInputInfo(LASTINPUTINFO *info) {
     struct timespec ts;
-    clock_gettime(CLOCK_MONOTONIC, &ts);
+    clock_gettime(CLOCK_MONOTONIC_COARSE, &ts);   /* the clock of Mono's Environment.TickCount */
     info->dwTime = (DWORD)(ts.tv_sec * 1000 + ts.tv_nsec / 1000000);
     return 1;
 }
@@ -251,6 +251,7 @@ DWORD GetExtendedTcpTable(void *table, DWORD *size, BOOL sort, DWORD family, DWO
         r->localPort[0] = lp >> 8; r->localPort[1] = lp & 0xFF;
         r->remotePort[0] = rp >> 8; r->remotePort[1] = rp & 0xFF;
         r->pid = owner_of(inode);
+        if (!r->pid) continue;  /* no process holds it (TIME_WAIT...): Windows names PID 0 there, which Mono cannot open */
         count++;
     }
     fclose(f);

@@ -90,6 +90,17 @@ Namespace My
             End Set
         End Property
 
+        ' Where VirusTotalScanner sends its requests (the VirusTotal API; a stand-in server in tests)
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://www.virustotal.com")>
+        Public Property VirusTotalUrl() As String
+            Get
+                Return CType(Me("VirusTotalUrl"), String)
+            End Get
+            Set(value As String)
+                Me("VirusTotalUrl") = value
+            End Set
+        End Property
+
         Public ReadOnly Property DPI() As Single
             Get
                 Return Global.BrasaVik.Settings.DpiScale
