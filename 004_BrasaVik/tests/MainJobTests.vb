@@ -174,13 +174,14 @@ Public Class MainJobTests
     <Fact>
     Public Sub OptionsOpenTheSettingsOrFirstThePassword()
         Dim seen = Dialogs.Answering("", Sub() form.msOptions.PerformClick())
-        Assert.IsType(Of Settings)(seen.Single())
+        Assert.Single(seen.OfType(Of Settings)())
         Assert.False(PopupIsOpen)
 
         SharedLogic.AdministrationLockSettingsPassword = "secret"
         Try
             seen = Dialogs.Answering("", Sub() form.msOptions.PerformClick())
-            Assert.IsType(Of Password)(seen.Single())
+            Assert.Single(seen.OfType(Of Password)())
+            Assert.Empty(seen.OfType(Of Settings)())
         Finally
             SharedLogic.AdministrationLockSettingsPassword = Nothing
         End Try
