@@ -12,8 +12,6 @@ Public Class BrasaVikServiceFixture
     Private ReadOnly service As Process
 
     Public Sub New()
-        ' The program's pipe handlers keep pool threads waiting for a client; the service calls must not wait for a thread
-        Threading.ThreadPool.SetMinThreads(100, 100)
         Directory.CreateDirectory(Folder)
         Dim exe = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/BrasaVikService/bin/Debug/net48/BrasaVikService.exe"))
         Dim address = New BrasaVikClient().Endpoint.Address.Uri.ToString()

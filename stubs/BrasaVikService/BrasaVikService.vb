@@ -30,6 +30,8 @@ Module Program
     End Sub
 End Module
 
+' Calls are served side by side, as the program's threads make them
+<ServiceBehavior(ConcurrencyMode:=ConcurrencyMode.Multiple, InstanceContextMode:=InstanceContextMode.PerCall)>
 Public Class Service
     Implements IBrasaVik
 
