@@ -2,7 +2,7 @@
 ' NotImplementedException on Linux. BrasaVik.vbproj compiles this file into the program only when it is built off
 ' Windows; it then sits in the program's root namespace, so Main's `ServiceController` binds to it before
 ' System.ServiceProcess. The one service is the BrasaVikService stand-in (stubs/BrasaVikService): it is Running while
-' the endpoint of BrasaVikClient (App.config) accepts a connection, else Stopped. The service name is taken as it is.
+' the endpoint of BrasaVikClient (App.config) answers a call, else Stopped. The service name is taken as it is.
 Imports System.ServiceProcess
 
 Public Class ServiceController
@@ -21,15 +21,15 @@ Public Class ServiceController
     End Property
 
     Public Sub Refresh()
+        ' A call that the service answers (a bare connection left unanswered can stall Mono's HTTP listener)
         Dim client As New VoodooTalk.BrasaVikClient()
-        Dim address = client.Endpoint.Address.Uri
-        client.Abort()
+        client.InnerChannel.OperationTimeout = TimeSpan.FromSeconds(10)
         Try
-            Using connection As New Net.Sockets.TcpClient()
-                connection.Connect(address.Host, address.Port)
-            End Using
+            client.IsCPNInstalled()
+            client.Close()
             currentStatus = ServiceControllerStatus.Running
-        Catch ex As Net.Sockets.SocketException
+        Catch ex As Exception When TypeOf ex Is ServiceModel.CommunicationException OrElse TypeOf ex Is Global.System.TimeoutException
+            client.Abort()
             currentStatus = ServiceControllerStatus.Stopped
         End Try
     End Sub
