@@ -20,6 +20,8 @@ Module Program
 
     Sub Main(args As String())
         StateFolder = If(args.Length > 0, args(0), AppDomain.CurrentDomain.BaseDirectory)
+        ' The HTTP listener and the calls share the thread pool: threads ready for calls that come together
+        Threading.ThreadPool.SetMinThreads(32, 32)
         Dim address = If(args.Length > 1, args(1), "http://127.0.0.1:8733/BrasaVikService")
         Using host As New ServiceHost(GetType(Service), New Uri(address))
             host.AddServiceEndpoint(GetType(IBrasaVik), New BasicHttpBinding(), "")
