@@ -7,12 +7,6 @@ Namespace VoodooTalk
         Inherits System.ServiceModel.ClientBase(Of IBrasaVik)
         Implements IBrasaVik
 
-        Public Sub New()
-            ' A connection idle for nearly as long as the service keeps it open (15 s) is not sent on again: a call sent
-            ' as the service closes it gets no reply until it times out
-            Net.ServicePointManager.FindServicePoint(Endpoint.Address.Uri).MaxIdleTime = 10000
-        End Sub
-
         Public Sub TakeSnapshot() Implements IBrasaVik.TakeSnapshot
             Channel.TakeSnapshot()
         End Sub
