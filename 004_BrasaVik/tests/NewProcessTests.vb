@@ -29,9 +29,6 @@ Public Class NewProcessTests
             gcc.WaitForExit()
         End Using
         Environment.SetEnvironmentVariable("BRASAVIK_PIPE_DIR", folder)
-        ' Each handler keeps pool threads waiting on its pipe after it is disposed: the later tests' service calls need
-        ' pool threads of their own
-        Threading.ThreadPool.SetMinThreads(16, 16)
         form.RecentBlockedProcesses.Clear()
         Watcher.SetValue(form, Nothing)
     End Sub
