@@ -17,8 +17,7 @@ Public Class SettingsTests
 
     Public Sub New(fixture As MainFormFixture, service As BrasaVikServiceFixture)
         main = fixture.Form
-        ' A client of its own: the earlier tests' handler threads used the form's client side by side, which can leave
-        ' Mono's client without the reply of a later call
+        ' A service client of its own, apart from the one the earlier tests' handler threads used
         main.BrasaVikService = New VoodooTalk.BrasaVikClient()
         main.snapshotStorage.ClearAll()
         main.UserLogs.ClearUserLog(sid)
