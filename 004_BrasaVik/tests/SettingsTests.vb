@@ -70,33 +70,23 @@ Public Class SettingsTests
     ''' pressed. A dialog of the given title first gets the keys (an xdotool command; {window} stands for the dialog).
     ''' </summary>
     Private Shared Sub Answering(action As Action, Optional title As String = Nothing, Optional keys As String = Nothing)
-        Dim done As New Threading.ManualResetEvent(False)
         Dim chosen = title Is Nothing
-        Dim answerer As New Threading.Thread(Sub()
-                                                 While Not done.WaitOne(500)
-                                                     Dim dialog = If(chosen, "", Xdo.Run("search --onlyvisible --maxdepth 1 --name ""^" & title & "$"""))
-                                                     If dialog <> "" Then
-                                                         Threading.Thread.Sleep(1500)
-                                                         Xdo.Run(keys.Replace("{window}", dialog.Split(ControlChars.Lf).Last()))
-                                                         chosen = True
-                                                         Continue While
-                                                     End If
-                                                     Dim buttons = Xdo.Run("search --onlyvisible --name ""^(Yes|OK|Open)$""").Split(ControlChars.Lf).
-                                                         Except(Xdo.Run("search --onlyvisible --maxdepth 1 --name """"").Split(ControlChars.Lf)).ToArray()
-                                                     If buttons.Any() Then
-                                                         Xdo.Run("mousemove --window " & buttons.Last() & " 5 5 click 1")
-                                                     Else
-                                                         Xdo.Run("key Return")
-                                                     End If
-                                                 End While
-                                             End Sub)
-        answerer.Start()
-        Try
-            action()
-        Finally
-            done.Set()
-            answerer.Join()
-        End Try
+        Xdo.Answering(Sub()
+                          Dim dialog = If(chosen, "", Xdo.Run("search --onlyvisible --maxdepth 1 --name ""^" & title & "$"""))
+                          If dialog <> "" Then
+                              Threading.Thread.Sleep(1500)
+                              Xdo.Run(keys.Replace("{window}", dialog.Split(ControlChars.Lf).Last()))
+                              chosen = True
+                              Return
+                          End If
+                          Dim buttons = Xdo.Run("search --onlyvisible --name ""^(Yes|OK|Open)$""").Split(ControlChars.Lf).
+                              Except(Xdo.Run("search --onlyvisible --maxdepth 1 --name """"").Split(ControlChars.Lf)).ToArray()
+                          If buttons.Any() Then
+                              Xdo.Run("mousemove --window " & buttons.Last() & " 5 5 click 1")
+                          Else
+                              Xdo.Run("key Return")
+                          End If
+                      End Sub, action)
         Assert.True(chosen)
     End Sub
 

@@ -46,10 +46,17 @@ Public NotInheritable Class Xdo
     ''' Runs the action while every window that comes up (a modal dialog would block the test) is answered with the key.
     ''' </summary>
     Public Shared Sub Answering(key As String, action As Action)
+        Answering(Sub() Run("key " & key), action)
+    End Sub
+
+    ''' <summary>
+    ''' Runs the action while the answer is given every half second (a modal dialog would block the test).
+    ''' </summary>
+    Public Shared Sub Answering(answer As Action, action As Action)
         Dim done As New Threading.ManualResetEvent(False)
         Dim answerer As New Threading.Thread(Sub()
                                                  While Not done.WaitOne(500)
-                                                     Run("key " & key)
+                                                     answer()
                                                  End While
                                              End Sub)
         answerer.Start()
