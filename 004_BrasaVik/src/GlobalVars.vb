@@ -96,13 +96,17 @@ Public Class CommandLineLists
 End Class
 
 ''' <summary>
-''' The password dialog: accepted when the text typed is the admin password.
+''' The password dialog: accepted when the text typed is the password it asks for.
 ''' </summary>
 Public Class Password
     Inherits Form
 
     Private WithEvents PasswordBox As New TextBox With {.UseSystemPasswordChar = True, .Dock = DockStyle.Top}
     Private WithEvents OkButton As New Button With {.Text = "OK", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.OK}
+
+    ' The password the text typed must match: the admin password, or a lock password of the settings window
+    Private ReadOnly expected As String = GlobalVars.authResult
+    Private ReadOnly lowercased As Boolean
 
     Public Sub New(prompt As String)
         Text = prompt
@@ -112,8 +116,16 @@ Public Class Password
         GlobalVars.PasswordAccepted = False
     End Sub
 
+    ' Asks for a lock password as the settings window keeps it (lowercased)
+    Public Sub New(prompt As String, lockPassword As String)
+        Me.New(prompt)
+        expected = lockPassword
+        lowercased = True
+    End Sub
+
     Private Sub OkButton_Click(sender As Object, e As EventArgs) Handles OkButton.Click
-        GlobalVars.PasswordAccepted = GlobalVars.authResult IsNot Nothing AndAlso PasswordBox.Text = GlobalVars.authResult
+        Dim typed = If(lowercased, PasswordBox.Text.ToLower(), PasswordBox.Text)
+        GlobalVars.PasswordAccepted = expected IsNot Nothing AndAlso typed = expected
     End Sub
 End Class
 

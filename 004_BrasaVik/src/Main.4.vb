@@ -244,7 +244,11 @@ Partial Public Class Main
 
             If MessageBox.Show("BrasaVik libraries conflicts have been detected." & Chr(13) & Chr(13) & "Click OK to install " & _
                                "missing files.", "Verification Error", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
-                Process.Start("https://www.product.example/download")
+                Try
+                    Process.Start("https://www.product.example/download")
+                Catch ex As Exception
+                    DeveloperLog.LogError("VSMAIN ERROR: " & ex.Message & vbNewLine & ex.StackTrace)
+                End Try
             End If
 
             ' Dispose then Application Exit

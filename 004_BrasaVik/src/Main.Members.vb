@@ -120,7 +120,7 @@ Partial Public Class Main
     ''' Asks for the settings password; the settings open once it is accepted.
     ''' </summary>
     Public Sub OpenPassword(message As String)
-        Using p1 As New Password(message)
+        Using p1 As New Password(message, dq)
             p1.ShowDialog()
         End Using
         If GlobalVars.PasswordAccepted Then
@@ -134,6 +134,8 @@ Partial Public Class Main
     ' Tray menu
     Private Sub ModeMenuItem_Click(sender As Object, e As EventArgs) Handles DisableToolStripMenuItem.Click, TrainingModeOnToolStripMenuItem.Click,
             IgnorePossibleMaliciousProcessesToolStripMenuItem.Click, AutomaticDetectionToolStripMenuItem.Click, AlwaysOnToolStripMenuItem.Click
+        'If trial has expired then the mode stays Expired
+        If GetMode() = VSMode.Expired Then Exit Sub
         If sender Is DisableToolStripMenuItem Then
             SetMode(VSMode.DisableProtection)
         ElseIf sender Is TrainingModeOnToolStripMenuItem Then

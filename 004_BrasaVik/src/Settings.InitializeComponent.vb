@@ -461,6 +461,8 @@ Partial Public Class Settings
     Private Sub UI_LoadThemeImagesInBackground()
         PicSpotlight.BackgroundImage = My.Resources.icoFrmSettings
         PicStartup.BackgroundImage = My.Resources.icoFrmStartup
+        ' The window, loaded at opacity 0, is shown now that its images are in
+        Opacity = 1
     End Sub
 
     ' Each scan option of Settings.7 is kept in VSSettings under its box's name

@@ -7,7 +7,7 @@ Imports BrasaVik
 ''' messages): it clicks the button with the given text, or closes the window. Gives the windows it met.
 ''' </summary>
 Friend NotInheritable Class Dialogs
-    Public Shared Function Answering(button As String, action As Action) As List(Of Form)
+    Public Shared Function Answering(button As String, action As Action, Optional password As String = Nothing) As List(Of Form)
         Dim known = Application.OpenForms.Cast(Of Form)().ToList()
         Dim seen As New List(Of Form)
         Using timer As New Timer With {.Interval = 200}
@@ -16,6 +16,7 @@ Friend NotInheritable Class Dialogs
                                            If known.Contains(window) Then Continue For
                                            If Not seen.Contains(window) Then seen.Add(window)
                                            Dim target = FindButton(window, button)
+                                           If password IsNot Nothing AndAlso TypeOf window Is Password Then window.Controls.OfType(Of TextBox)().Single().Text = password
                                            If target IsNot Nothing Then
                                                target.PerformClick()
                                            Else
@@ -126,6 +127,10 @@ Public Class MainJobTests
                 Assert.Equal(i = j, items(j).Checked)
             Next
         Next
+        ' An expired licence is not left from the tray menu
+        form.SetMode(VSMode.Expired)
+        form.AlwaysOnToolStripMenuItem.PerformClick()
+        Assert.Equal(VSMode.Expired, form.GetMode())
 
         form.AutoReactivateToolStripMenuItem.PerformClick()
         Try
@@ -179,9 +184,13 @@ Public Class MainJobTests
 
         SharedLogic.AdministrationLockSettingsPassword = "secret"
         Try
-            seen = Dialogs.Answering("", Sub() form.msOptions.PerformClick())
+            ' The lock password is kept lowercased; a wrong one keeps the settings shut, the right one opens them, visible
+            seen = Dialogs.Answering("OK", Sub() form.msOptions.PerformClick(), "Wrong")
             Assert.Single(seen.OfType(Of Password)())
             Assert.Empty(seen.OfType(Of Settings)())
+            seen = Dialogs.Answering("OK", Sub() form.msOptions.PerformClick(), "Secret")
+            Assert.Single(seen.OfType(Of Password)())
+            Assert.Equal(1.0, seen.OfType(Of Settings)().Single().Opacity)
         Finally
             SharedLogic.AdministrationLockSettingsPassword = Nothing
         End Try

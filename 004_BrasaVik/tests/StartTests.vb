@@ -20,7 +20,7 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub AFirstStartInstallsCpnAndExitsTheNextReachesTheExpiryCheck()
+    Public Sub AFirstStartInstallsCpnAndExitsTheNextEndAtTheExpiryCheck()
         Dim folder = Path.Combine(Path.GetTempPath(), "brasavik-start-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         For Each file In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
@@ -42,22 +42,25 @@ Public Class StartTests
                 Assert.True(client.IsCPNInstalled())
             End Using
 
-            ' Second start: the start chain runs up to the hard expiry date, which shows "Verification Error"
-            Using program = StartProgram(folder)
-                Dim window = ""
-                For waited = 1 To 90
-                    window = Xdo.Run("search --name ""Verification Error""")
-                    If window <> "" OrElse program.WaitForExit(1000) Then Exit For
-                Next
-                Assert.NotEqual("", window)
-                Assert.False(program.HasExited)
-                For Each storageFile In {"VSSettings", "lb", "lc", "ld", "le"}
-                    Assert.True(IO.File.Exists(Path.Combine(folder, storageFile)), storageFile)
-                Next
-                Xdo.Run("mousemove --polar 0 0 windowfocus " & window & " key Escape")
-                Assert.True(program.WaitForExit(30000))
-                Assert.Equal(255, program.ExitCode)
-            End Using
+            ' Next starts: the start chain runs up to the hard expiry date, which shows "Verification Error"; either
+            ' answer ends the program (Yes, the default button, first tries to open the download page)
+            For Each answer In {"Tab space", "Return"}
+                Using program = StartProgram(folder)
+                    Dim window = ""
+                    For waited = 1 To 90
+                        window = Xdo.Run("search --name ""Verification Error""")
+                        If window <> "" OrElse program.WaitForExit(1000) Then Exit For
+                    Next
+                    Assert.NotEqual("", window)
+                    Assert.False(program.HasExited)
+                    For Each storageFile In {"VSSettings", "lb", "lc", "ld", "le"}
+                        Assert.True(IO.File.Exists(Path.Combine(folder, storageFile)), storageFile)
+                    Next
+                    Xdo.Run("mousemove --polar 0 0 windowfocus " & window & " key " & answer)
+                    Assert.True(program.WaitForExit(30000), answer)
+                    Assert.Equal(255, program.ExitCode)
+                End Using
+            Next
         Finally
             Directory.Delete(folder, True)
         End Try
