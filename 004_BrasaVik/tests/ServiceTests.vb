@@ -3,7 +3,8 @@ Imports System.ServiceProcess
 Imports BrasaVik.VoodooTalk
 
 ''' <summary>
-''' Starts the service stand-in (stubs/BrasaVikService, built beforehand) on a state folder of its own, stops it after.
+''' Starts the service stand-in (stubs/BrasaVikService, built beforehand) on a state folder of its own, for the program
+''' that the tests run here (its storage beside them), stops it after.
 ''' </summary>
 Public Class BrasaVikServiceFixture
     Implements IDisposable
@@ -15,7 +16,7 @@ Public Class BrasaVikServiceFixture
         Directory.CreateDirectory(Folder)
         Dim exe = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/BrasaVikService/bin/Debug/net48/BrasaVikService.exe"))
         Dim address = New BrasaVikClient().Endpoint.Address.Uri.ToString()
-        service = Process.Start(New ProcessStartInfo("mono", """" & exe & """ """ & Folder & """ " & address) With {.UseShellExecute = False})
+        service = Process.Start(New ProcessStartInfo("mono", """" & exe & """ """ & AppDomain.CurrentDomain.BaseDirectory & """ """ & Folder & """ " & address) With {.UseShellExecute = False})
         Try
             Using sc As New ServiceController("")
                 sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30))
@@ -132,10 +133,13 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub TakeSnapshotListsTheProgramsWithTheirSizes()
+    Public Sub TakeSnapshotPutsTheProgramsIntoTheProgramsSnapshotStorage()
         Using client As New BrasaVikClient()
             client.TakeSnapshot()
+            Dim snapshot = New SnapShotStorage(Main.Path.lc).GetAllProcess()
+            For Each program In {"/usr/bin/env", "/usr/bin/xdotool"}
+                Assert.Single(snapshot, New ProcessItem(0, program, program, client.GetSHA256(program), Nothing))
+            Next
         End Using
-        Assert.Contains(New FileInfo("/usr/bin/env").Length & "  /usr/bin/env", IO.File.ReadAllLines(Path.Combine(folder, "snapshot")))
     End Sub
 End Class

@@ -7,22 +7,27 @@
 '   QuarantineFile             moves the file to the given destination
 '   IsCPNInstalled/InstallCPN  a flag "cpn" in the state file (not installed until InstallCPN)
 '   AutoStartWithWindows       a flag "autostart" in the state file
-'   TakeSnapshot               writes "size  path" of each program file in /usr/bin (this machine's program folder,
-'                              symbolic links left out) to the file "snapshot"
-' The state file "state" and the "snapshot" file are kept in the folder given as first argument (default: beside the exe).
-' Start: mono BrasaVikService.exe [folder [address]]; it runs until killed.
+'   TakeSnapshot               puts each program file in /usr/bin (this machine's program folder, symbolic links left
+'                              out) into the program's snapshot storage (the file "lc" in the program's folder, through
+'                              the program's own SnapShotStorage): its path, its name as the program's new-process
+'                              handlers take it from a path, and its SHA-256 as GetSHA256 gives it; programs already
+'                              there are left as they are
+' Start: mono BrasaVikService.exe [programFolder [stateFolder [address]]]; it runs until killed. The program's folder
+' is where BrasaVik.exe keeps its storage; the state file "state" is kept in the state folder (both default: beside
+' this exe).
 Imports System.IO
 Imports System.Security.Cryptography
 Imports System.ServiceModel
 
 Module Program
-    Public StateFolder As String
+    Public ProgramFolder, StateFolder As String
 
     Sub Main(args As String())
-        StateFolder = If(args.Length > 0, args(0), AppDomain.CurrentDomain.BaseDirectory)
+        ProgramFolder = If(args.Length > 0, args(0), AppDomain.CurrentDomain.BaseDirectory)
+        StateFolder = If(args.Length > 1, args(1), AppDomain.CurrentDomain.BaseDirectory)
         ' The HTTP listener and the calls share the thread pool: threads ready for calls that come together
         Threading.ThreadPool.SetMinThreads(32, 32)
-        Dim address = If(args.Length > 1, args(1), "http://127.0.0.1:8733/BrasaVikService")
+        Dim address = If(args.Length > 2, args(2), "http://127.0.0.1:8733/BrasaVikService")
         Using host As New ServiceHost(GetType(Service), New Uri(address))
             host.AddServiceEndpoint(GetType(IBrasaVik), New BasicHttpBinding(), "")
             host.Open()
@@ -63,7 +68,13 @@ Public Class Service
 
     Public Sub TakeSnapshot() Implements IBrasaVik.TakeSnapshot
         Dim programs = Directory.GetFiles("/usr/bin").Where(Function(f) Not File.GetAttributes(f).HasFlag(FileAttributes.ReparsePoint))
-        File.WriteAllLines(Path.Combine(StateFolder, "snapshot"), programs.Select(Function(f) New FileInfo(f).Length & "  " & f))
+        Dim snapshotFile = Path.Combine(ProgramFolder, "lc")
+        If Not File.Exists(snapshotFile) Then BrasaVik.Storage.InitializeSnapShotFileSchema(snapshotFile)
+        Dim snapshot As New BrasaVik.SnapShotStorage(snapshotFile)
+        For Each program In programs
+            Dim item As New BrasaVik.ProcessItem(0, program.Substring(program.LastIndexOf("\"c) + 1), program, GetSHA256(program), Nothing)
+            If Not snapshot.DoesProcessExists(item) Then snapshot.AddProcess(item)
+        Next
     End Sub
 
     Public Function IsCPNInstalled() As Boolean Implements IBrasaVik.IsCPNInstalled
