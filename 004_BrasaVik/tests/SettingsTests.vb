@@ -312,6 +312,8 @@ Public Class SettingsTests
 
             Assert.Empty(main.UserLogs.GetUserLog(sid))
             Assert.DoesNotContain("/usr/bin/aa", Paths())
+            ' The service's new snapshot is the whitelist again
+            Assert.Contains("/usr/bin/env", Column(form.ProcessGrid, 1))
             Assert.Null(VSSettings.StringItem("RegKey"))
             Assert.Equal(0, form.dgUserLog.Rows.Count)
         Finally
