@@ -1,5 +1,5 @@
 ' STAND-IN for the Windows service behind the WCF contract IBrasaVik (the program's BrasaVikClient talks to it).
-' It hosts IBrasaVik (the program's Classes.vb, compiled by link) over BasicHttpBinding at
+' It hosts IBrasaVik (the program's Classes.vb, from the program's assembly) over BasicHttpBinding at
 ' http://127.0.0.1:8733/BrasaVikService and does each operation's work on this machine:
 '   GetSHA256                  SHA-256 of the file as lowercase hex ("" when the file does not exist)
 '   GetParentProcess           the parent pid from /proc/<pid>/stat (-1 when there is none)
@@ -18,6 +18,7 @@
 Imports System.IO
 Imports System.Security.Cryptography
 Imports System.ServiceModel
+Imports BrasaVik
 
 Module Program
     Public ProgramFolder, StateFolder As String
@@ -69,10 +70,10 @@ Public Class Service
     Public Sub TakeSnapshot() Implements IBrasaVik.TakeSnapshot
         Dim programs = Directory.GetFiles("/usr/bin").Where(Function(f) Not File.GetAttributes(f).HasFlag(FileAttributes.ReparsePoint))
         Dim snapshotFile = Path.Combine(ProgramFolder, "lc")
-        If Not File.Exists(snapshotFile) Then BrasaVik.Storage.InitializeSnapShotFileSchema(snapshotFile)
-        Dim snapshot As New BrasaVik.SnapShotStorage(snapshotFile)
+        If Not File.Exists(snapshotFile) Then Storage.InitializeSnapShotFileSchema(snapshotFile)
+        Dim snapshot As New SnapShotStorage(snapshotFile)
         For Each program In programs
-            Dim item As New BrasaVik.ProcessItem(0, program.Substring(program.LastIndexOf("\"c) + 1), program, GetSHA256(program), Nothing)
+            Dim item As New ProcessItem(0, program.Substring(program.LastIndexOf("\"c) + 1), program, GetSHA256(program), Nothing)
             If Not snapshot.DoesProcessExists(item) Then snapshot.AddProcess(item)
         Next
     End Sub
