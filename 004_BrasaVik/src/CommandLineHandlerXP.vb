@@ -153,7 +153,7 @@ Public Class CommandLineHandlerXP
 
                 If Utilities.Levenshtein_distance(newProcessCommandLine, SuspectedMaliciousCmdLnLine) < 35 Then
 
-                    allows = True
+                    Return False
                 End If
             Next
             Dim strictStringDifferenceCompareCmdLn As Integer = 25

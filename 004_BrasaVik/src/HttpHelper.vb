@@ -22,7 +22,7 @@ Public Class HttpHelper
                                                LocalSettings.subscriberID,
                                                Uri.EscapeDataString(LocalSettings.subscriberKey),
                                                LocalSettings.machinename,
-                                               csvlist)
+                                               Uri.EscapeDataString(csvlist))
 
                 Using client = New WebClient()
                     'NOTE:  This Accept Header is CRITICAL, without it the post will fail!!

@@ -53,9 +53,11 @@ Partial Public Class Main
                 DeveloperLog.LogError("Failed to initialize Shield's background service. Please restart your computer to fix this issue.")
                 Environment.Exit(-1)
             End If
-            MessageBox.Show("Failed to initialize Shield's background service. Please restart your computer to fix this issue.")
-            DeveloperLog.LogError("Failed to initialize Shield's background service. Please restart your computer to fix this issue.")
-            Environment.Exit(-1)
+            If Not BrasaVikService.IsCPNInstalled() Then
+                MessageBox.Show("Failed to initialize Shield's background service. Please restart your computer to fix this issue.")
+                DeveloperLog.LogError("Failed to initialize Shield's background service. Please restart your computer to fix this issue.")
+                Environment.Exit(-1)
+            End If
         End If
 
         LoadGlobalSettings()

@@ -81,13 +81,14 @@ Partial Public Class Main
     <System.Security.Permissions.EnvironmentPermission(System.Security.Permissions.SecurityAction.Demand, Unrestricted:=True)>
     Public Sub MonitorProcess()
 
-        Try
-            ' Two counters, each round takes 0.25 sec
+        ' Two counters, each round takes 0.25 sec
 
-            Dim iterator As Integer = 0           ' This one is to run regular monitoring tasks
-            Dim extIterator As Integer = 0        ' This one is to count down the extended expiry time
+        Dim iterator As Integer = 0           ' This one is to run regular monitoring tasks
+        Dim extIterator As Integer = 0        ' This one is to count down the extended expiry time
 
-            While True
+        ' A failing round is logged; monitoring goes on with the next round
+        While True
+            Try
 
                 Threading.Thread.Sleep(250)
 
@@ -159,11 +160,10 @@ Partial Public Class Main
                 If extIterator > 30 Then extIterator = 1
 
 
-            End While
-
-        Catch exc As Exception
-            DeveloperLog.LogError(TranslateMessage("Monitoring", 2) & exc.Message & TranslateMessage("Monitoring", 3) & exc.StackTrace)
-        End Try
+            Catch exc As Exception
+                DeveloperLog.LogError(TranslateMessage("Monitoring", 2) & exc.Message & TranslateMessage("Monitoring", 3) & exc.StackTrace)
+            End Try
+        End While
 
     End Sub
 

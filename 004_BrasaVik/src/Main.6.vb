@@ -131,15 +131,16 @@ Partial Public Class Main
     'Ask the user about a new Start Menu item and delete it unless it is allowed
     Private Shared Sub StartMenuItemCreated(ByVal sender As Object, ByVal e As FileSystemEventArgs)
         If Not (e.FullPath.ToLower().Contains("") Or e.FullPath.ToLower().Contains("")) Then
-            Dim ownerForm As New Form()
-            ownerForm.TopMost = True
-            If MessageBox.Show(ownerForm, "" & e.Name & "", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then
-                If Directory.Exists(e.FullPath) Then
-                    Directory.Delete(e.FullPath)
-                ElseIf File.Exists(e.FullPath) Then
-                    File.Delete(e.FullPath)
+            Using ownerForm As New Form()
+                ownerForm.TopMost = True
+                If MessageBox.Show(ownerForm, "" & e.Name & "", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then
+                    If Directory.Exists(e.FullPath) Then
+                        Directory.Delete(e.FullPath, True)
+                    ElseIf File.Exists(e.FullPath) Then
+                        File.Delete(e.FullPath)
+                    End If
                 End If
-            End If
+            End Using
         End If
     End Sub
 

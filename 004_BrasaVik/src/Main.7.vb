@@ -187,6 +187,8 @@ Partial Public Class Main
                 Dim response1 As System.Net.HttpWebResponse = CType(request1.GetResponse, System.Net.HttpWebResponse)
                 Dim reader1 As New System.IO.StreamReader(response1.GetResponseStream)
                 Dim check1 As String = reader1.ReadToEnd
+                reader1.Close()
+                response1.Close()
                 If check1.Length <= 5 And check1.Contains(qw) = False Then
                     If MessageBox.Show(gs.va, gs.vb, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
                         Process.Start(gs.vc)

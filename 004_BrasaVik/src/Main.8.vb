@@ -32,7 +32,7 @@ Partial Public Class Main
                     For Each Reg2_Path In regkeyUninstall.GetSubKeyNames()
                         reg2_key = regkeyUninstall.OpenSubKey(Reg2_Path)
                         For Each str_Path In reg2_key.GetValueNames()
-                            If (str_Path <> Nothing) Then
+                            If (str_Path Is Nothing) Then
                                 Continue For
                             End If
                             str_Value = reg2_key.GetValue(str_Path).ToString().ToLower()
@@ -62,6 +62,7 @@ Partial Public Class Main
                                 DeveloperLog.LogInfo(String.Concat(prefix0))
                             End If
                         Next
+                        reg2_key.Close()
                     Next
                 Catch ex As Exception
                     DeveloperLog.LogError(("Main.vb-TakeCustomSnapshot(): " + ex.Message + vbCrLf + ex.StackTrace))

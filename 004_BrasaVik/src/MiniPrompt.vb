@@ -69,7 +69,10 @@ Public Class MiniPrompt
     End Sub
 
     Private Sub MiniPrompt_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        UpdateUserPromptFormTimer.Dispose()
+        ' Waits for a running timer callback, which invokes onto this form's handle
+        Using callbacksDone As New ManualResetEvent(False)
+            If UpdateUserPromptFormTimer.Dispose(callbacksDone) Then callbacksDone.WaitOne()
+        End Using
     End Sub
 
     Private Sub UpdateUserPromptForm()
@@ -81,6 +84,9 @@ Public Class MiniPrompt
     End Sub
 
     Private Sub UPFormTimerUpdate(state As Object)
+
+        ' The form is not shown yet
+        If Not IsHandleCreated Then Return
 
         If mMouseOverForm Then
 
@@ -161,8 +167,8 @@ Public Class MiniPrompt
             MainMessageLabel.Text = mFormMessage
 
             sizeOfWorkingArea = Screen.GetWorkingArea(New Point())
-            PopUpXpos = sizeOfWorkingArea.Width - Me.Width
-            PopUpYpos = sizeOfWorkingArea.Height - Me.Height
+            PopUpXpos = sizeOfWorkingArea.Right - Me.Width
+            PopUpYpos = sizeOfWorkingArea.Bottom - Me.Height
 
             Me.Location = New Point(PopUpXpos, PopUpYpos)
 
@@ -292,9 +298,9 @@ Public Class MiniPrompt
             End If
 
             workingArea = Screen.GetWorkingArea(New Point())
-            shiftRight = workingArea.Width - Me.Width
+            shiftRight = workingArea.Right - Me.Width
 
-            Me.Location = New Point(shiftRight, 0)
+            Me.Location = New Point(shiftRight, workingArea.Top)
 
             FormHelper.AnimateWindow(Me, True, True)
 

@@ -202,7 +202,6 @@ nextt:
                             allowNextHash = False
                             allowedHash = String.Empty
                             allowed = True
-                            Return
                         End If
 
                         If Not allowed Then
@@ -366,8 +365,6 @@ nextt:
                             Loop
                         End If
 
-                        details.DoneEvent.Set()
-                        details.Used = False
                     End If
 
                 Catch ex As Exception
@@ -380,6 +377,9 @@ nextt:
                     End If
 
                     Utilities.FlushMemory()
+                    details.StartedEvent.Set()
+                    details.DoneEvent.Set()
+                    details.Used = False
                 End Try
             End Using
         End Using
@@ -684,11 +684,11 @@ end1:
         Dim blocked As Boolean
 
         Try
-            If processItem.ProcessPath = "c:\windows" Then
+            If processItem.ProcessPath.StartsWith("c:\windows\") Then
                 result = False
-            ElseIf processItem.ProcessPath = "c:\program files" Then
+            ElseIf processItem.ProcessPath.StartsWith("c:\program files\") Then
                 result = False
-            ElseIf processItem.ProcessPath = "c:\program files (x86)" Then
+            ElseIf processItem.ProcessPath.StartsWith("c:\program files (x86)\") Then
                 result = False
             ElseIf processItem.ProcessPath = "" Then
                 result = False
@@ -912,7 +912,7 @@ end1:
                     AlertOnly = True
                 End If
 
-                If GlobalVars.EnableSystemProcessRestrictions AndAlso (parentPath.StartsWith("c:") Or parentPath.StartsWith("") Or parentPath.StartsWith("d:") Or parentPath.StartsWith("e:") Or parentPath.StartsWith("f:") Or parentPath.StartsWith("g:") Or parentPath.StartsWith("h:") Or parentPath.StartsWith("i:") Or parentPath.StartsWith("j:") Or parentPath.StartsWith("k:") Or parentPath.StartsWith("l:")) Then
+                If GlobalVars.EnableSystemProcessRestrictions AndAlso parentPath.StartsWith(System.Environment.GetFolderPath(Environment.SpecialFolder.Windows).ToLower) Then
                     AlertOnly = True
                 End If
             End If

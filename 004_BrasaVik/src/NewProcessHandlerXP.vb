@@ -90,6 +90,8 @@ Public Class NewProcessHandlerXP
         Dim ThreadDetails As ThreadDetails = state
         Dim nativeOverlapped As Threading.NativeOverlapped
         Dim bytesWritten As Integer
+        Dim pipeBuffer(2048) As Byte
+        Dim sendBuffer() As Byte
 
         Using security As SecurityAttributes = SecurityAttributes.Create()
             Using pipeHandle As SafeFileHandle = kernel32.CreateNamedPipe(pname, 3, 6, 255, 2048, 2048, 0, security)
@@ -146,6 +148,7 @@ Public Class NewProcessHandlerXP
                                 GlobalVars.UnkillableProcessCache.Add(CStr(runningProcess.Id))
                             Next
                         End If
+                        processname = If(getcommandline(processId), String.Empty)
 
                         Dim mode As VSMode = MainForm.GetMode()
 
@@ -178,7 +181,7 @@ Public Class NewProcessHandlerXP
                             End If
                         End If
 
-                        If GlobalVars.authResult <> Nothing AndAlso (currentProcess.ProcessName = "brasavikpatcher.exe" Or currentProcess.ProcessName = "brasavikservice.exe" Or currentProcess.ProcessName = "brasavikUI.exe" Or currentProcess.ProcessName = "installer.exe" Or currentProcess.ProcessName = "patch.exe" Or currentProcess.ProcessName = "option.exe" Or currentProcess.ProcessName = "uninstaller.exe" Or currentProcess.ProcessName = "logonui.exe") Then
+                        If GlobalVars.authResult <> Nothing AndAlso (currentProcess.ProcessName = "brasavikpatcher.exe" Or currentProcess.ProcessName = "brasavikservice.exe" Or currentProcess.ProcessName = "brasavikui.exe" Or currentProcess.ProcessName = "installer.exe" Or currentProcess.ProcessName = "patch.exe" Or currentProcess.ProcessName = "option.exe" Or currentProcess.ProcessName = "uninstaller.exe" Or currentProcess.ProcessName = "logonui.exe") Then
                             GlobalVars.AuthResultCode = "1"
 
                             '////////GUI BLOCKING FIX FOR ALL ACCEPTING///////
@@ -230,17 +233,17 @@ Public Class NewProcessHandlerXP
                             Dim windowTitle As String = currentProcess.ProcessPath
                             Dim windowHandle As Integer
 
-                            If currentProcess.ProcessPath = "cmd.exe" Or currentProcess.ProcessPath = "powershell.exe" Or currentProcess.ProcessPath = "regedit.exe" Or currentProcess.ProcessPath = "wscript.exe" Or currentProcess.ProcessPath = "cscript.exe" Then
-                                If currentProcess.ProcessPath = "cmd.exe" Then
+                            If currentProcess.ProcessName = "cmd.exe" Or currentProcess.ProcessName = "powershell.exe" Or currentProcess.ProcessName = "regedit.exe" Or currentProcess.ProcessName = "wscript.exe" Or currentProcess.ProcessName = "cscript.exe" Then
+                                If currentProcess.ProcessName = "cmd.exe" Then
                                     windowTitle = "Command Prompt"
                                 End If
-                                If currentProcess.ProcessPath = "regedit.exe" Then
+                                If currentProcess.ProcessName = "regedit.exe" Then
                                     windowTitle = "Registry Editor"
                                 End If
-                                If currentProcess.ProcessPath = "powershell.exe" Then
+                                If currentProcess.ProcessName = "powershell.exe" Then
                                     windowTitle = "Windows PowerShell"
                                 End If
-                                If currentProcess.ProcessPath = "wscript.exe" Then
+                                If currentProcess.ProcessName = "wscript.exe" Then
                                     windowTitle = "Windows Script Host"
                                 End If
                             End If
@@ -258,8 +261,6 @@ Public Class NewProcessHandlerXP
                             End While
                         End If
 
-                        ThreadDetails.DoneEvent.Set()
-                        ThreadDetails.Used = False
                     End If
 
                 Catch ex As Exception
@@ -270,6 +271,9 @@ Public Class NewProcessHandlerXP
                         kernel32.CloseHandle(pipeHandle)
                     End If
                     Utilities.FlushMemory()
+                    ThreadDetails.StartedEvent.Set()
+                    ThreadDetails.DoneEvent.Set()
+                    ThreadDetails.Used = False
                 End Try
 
             End Using

@@ -31,8 +31,9 @@ Public Class ParentProcess
         ''' <returns>An instance of the Process class.</returns>
         <EnvironmentPermission(SecurityAction.Demand, Unrestricted:=True)> _
         Public Shared Function GetParentProcess(ByVal id As Integer) As Process
-            Dim proc As Process = Process.GetProcessById(id)
-            Return GetParentProcess(proc.Handle)
+            Using proc As Process = Process.GetProcessById(id)
+                Return GetParentProcess(proc.Handle)
+            End Using
         End Function
 
         ''' <summary>

@@ -269,7 +269,7 @@ Public Class RealtimeScanner
                 End If
 
             Catch ex As Exception
-                Dim ErrorParts As String() = {StringTable.Decode("", 6), ex.Message, StringTable.Decode("", 0), ex.StackTrace, StringTable.Decode("", 6), ScannedProcessItem.ProcessPath}
+                Dim ErrorParts As String() = {StringTable.Decode("", 6), ex.Message, StringTable.Decode("", 0), ex.StackTrace, StringTable.Decode("", 6), procItem.ProcessPath}
                 DeveloperLog.LogError(String.Concat(ErrorParts))
             End Try
         Next
@@ -466,7 +466,7 @@ Public Class RealtimeScanner
                 End If
 
             Catch ex As Exception
-                Dim ErrorParts As String() = {StringTable.Decode("", 2), ex.Message, StringTable.Decode("", 1), ex.StackTrace, StringTable.Decode("", 5), ScannedProcessItem.ProcessPath}
+                Dim ErrorParts As String() = {StringTable.Decode("", 2), ex.Message, StringTable.Decode("", 1), ex.StackTrace, StringTable.Decode("", 5), processP}
                 DeveloperLog.LogError(String.Concat(ErrorParts))
             End Try
 

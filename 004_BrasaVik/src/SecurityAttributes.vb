@@ -25,11 +25,11 @@ Public NotInheritable Class SecurityAttributes
     Public bInheritHandle As Integer
 
     ''' <summary>
-    ''' Creates a default SecurityAttributes object, 
+    ''' Creates a default SecurityAttributes object: the default security descriptor, a handle that is not inherited
     ''' </summary>
     ''' <returns>SecurityAttributes object.</returns>
     Public Shared Function Create() As SecurityAttributes
-        Return Create(New RawSecurityDescriptor(ControlFlags.DiscretionaryAclPresent, Nothing, Nothing, Nothing, Nothing))
+        Return New SecurityAttributes() With {.nLength = Marshal.SizeOf(GetType(SecurityAttributes))}
     End Function
 
     ''' <summary>

@@ -142,9 +142,9 @@ Partial Class Settings
     Private Sub pnlQuarantine_MouseWheel(sender As Object, e As MouseEventArgs)
         Try
             If e.Delta > 0 Then
-                System.Windows.Forms.SendKeys.Send("{DOWN}")
-            Else
                 System.Windows.Forms.SendKeys.Send("{UP}")
+            Else
+                System.Windows.Forms.SendKeys.Send("{DOWN}")
             End If
         Catch ex As Exception
             DeveloperLog.LogError("Mouse scroll failed: " & ex.Message & "@" & ex.StackTrace)
@@ -172,9 +172,11 @@ Partial Class Settings
             If MessageBox.Show("You are about to remove ALL commandline filters." & vbNewLine & "This action cannot be undone." & cmdline, "Do you wish to continue?", MessageBoxButtons.YesNo) <> Windows.Forms.DialogResult.Yes Then
                 Exit Sub
             Else
-                _Main.commandlineStorage.RemoveItem(New String(CType(cmdline, Char())))
+                For Each filter As String In _Main.commandlineStorage.GetAllCommandLines()
+                    _Main.commandlineStorage.RemoveItem(filter)
+                Next
             End If
-            dgvCommandline.Rows.Remove(dgvCommandline.Rows(QuarantineEntry.RowIndex))
+            dgvCommandline.Rows.Clear()
             populateIgnoreList()
         Catch ex As Exception
             DeveloperLog.LogError("Remove Commandline entry failed: " & ex.Message & "@" & ex.StackTrace)

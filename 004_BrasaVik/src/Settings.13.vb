@@ -2,6 +2,7 @@ Partial Public Class Settings
     Inherits System.Windows.Forms.Form
 
     Dim aeq As String
+    Dim aeq2 As String
     Dim aer As Integer
 
     Private Sub PickHighlightColor(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -83,37 +84,37 @@ Partial Public Class Settings
         If (e.Button = Windows.Forms.MouseButtons.Left) Then
             If Me.__nb5fdde87a1d6c03ded5f13b9().Text = au.aja("", 3) Then
                 Me.__nb5fdde87a1d6c03ded5f13b9().Text = au.aja("", 2)
-                q.ip = aeq
-                Me.__nd372dfb260311b6b19c23353().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n2928dd2145a722998288bb6c().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n803329c08b4b35e27994f311().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__na9797c2dfe7366b28f4b1aa4().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n5fc62c0394f98c85c5667579().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__nd0608e1fc39e7aa1cb52e8ff().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n639cf11ab1789552fb7a712b().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__ne6ebae0f3bf1928a98088c6d().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n6535f70af26267255c47d349().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__nab490ab81dd883cdc5295c96().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n4a3df829d5a4f801633ff26b().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n506c055879ed12e1f10c3489().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__ne7e4ce67abb3e61fe432ca7b().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n56031c4b4087dab978254e97().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__nb680de213306d5db1477fee1().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__nc46314a0a7a6f628506f6d86().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__naedfba34553e64a42e9543d1().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n9e125a1eb9536b3ced6edba1().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__ndb4257d2f1e8c39d10bad122().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n0fa58377a3baed4efad3469e().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__naa61f70167271d158c96e048().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n8ea4971dbf9199207935500b().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__nb5fdde87a1d6c03ded5f13b9().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.__n8bf17418c2f35df4ff95685f().BackColor = Drawing.ColorTranslator.FromHtml(aeq)
+                q.ip = aeq2
+                Me.__nd372dfb260311b6b19c23353().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n2928dd2145a722998288bb6c().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n803329c08b4b35e27994f311().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__na9797c2dfe7366b28f4b1aa4().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n5fc62c0394f98c85c5667579().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__nd0608e1fc39e7aa1cb52e8ff().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n639cf11ab1789552fb7a712b().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__ne6ebae0f3bf1928a98088c6d().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n6535f70af26267255c47d349().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__nab490ab81dd883cdc5295c96().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n4a3df829d5a4f801633ff26b().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n506c055879ed12e1f10c3489().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__ne7e4ce67abb3e61fe432ca7b().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n56031c4b4087dab978254e97().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__nb680de213306d5db1477fee1().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__nc46314a0a7a6f628506f6d86().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__naedfba34553e64a42e9543d1().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n9e125a1eb9536b3ced6edba1().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__ndb4257d2f1e8c39d10bad122().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n0fa58377a3baed4efad3469e().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__naa61f70167271d158c96e048().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n8ea4971dbf9199207935500b().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__nb5fdde87a1d6c03ded5f13b9().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Me.__n8bf17418c2f35df4ff95685f().BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
             Else
                 Me.__nb5fdde87a1d6c03ded5f13b9().FlatAppearance.BorderColor = Drawing.ColorTranslator.FromHtml(q.ip)
                 Using dialog = New ColorDialog()
                     dialog.Color = Drawing.ColorTranslator.FromHtml(q.ip)
                     If Not (dialog.ShowDialog() <> Windows.Forms.DialogResult.OK) Then
-                        aeq = q.ip
+                        aeq2 = q.ip
                         Dim chosen As System.Drawing.Color = dialog.Color
                         q.ip = CStr(chosen.ToArgb())
                         Me.__nd372dfb260311b6b19c23353().BackColor = Drawing.ColorTranslator.FromHtml(q.ip)

@@ -2,12 +2,12 @@ Partial Public Class Settings
     Inherits System.Windows.Forms.Form
 
     Private ProcessGridHit As DataGridView.HitTestInfo
-    Dim oldcolor As String, whichcell As Integer
+    Dim oldcolor As String, oldcolor2 As String, whichcell As Integer
 
     Private Sub SelectColours(sender As Object, e As MouseEventArgs)
         'COLOURS SETTINGS VOODOO
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            If btnChangeColour.Text = "Colour" Then
+            If btnChangeColour.Text = "Undo" Then
                 btnChangeColour.Text = "Colour"
                 Globals.ForeColor = oldcolor
                 btnGoodForward.ForeColor = ColorTranslator.FromHtml(oldcolor)
@@ -67,7 +67,7 @@ Partial Public Class Settings
             End If
 
         ElseIf e.Button = Windows.Forms.MouseButtons.Right And whichcell = 7 Then
-            btnChangeColour.Text = "Colour"
+            btnChangeColour.Text = "Undo"
             whichcell = 0
         End If
     End Sub
@@ -76,9 +76,9 @@ Partial Public Class Settings
     Private Sub SetBackColor(sender As Object, e As MouseEventArgs)
         'COLOURS SETTINGS VOODOO
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            If btnChangeColour2.Text = "Colour" Then
+            If btnChangeColour2.Text = "Undo" Then
                 btnChangeColour2.Text = "Colour"
-                Globals.NormalColor = oldcolor
+                Globals.NormalColor = oldcolor2
                 btnAESkey.FlatAppearance.MouseOverBackColor = ColorTranslator.FromHtml(oldcolor)
                 btnSnapshotShortcut.FlatAppearance.MouseOverBackColor = ColorTranslator.FromHtml(oldcolor)
                 btnSaveNotes.FlatAppearance.MouseOverBackColor = ColorTranslator.FromHtml(oldcolor)
@@ -109,7 +109,7 @@ Partial Public Class Settings
                 Using dialog As New ColorDialog()
                     dialog.Color = ColorTranslator.FromHtml(Globals.NormalColor)
                     If dialog.ShowDialog() = DialogResult.OK Then
-                        oldcolor = Globals.NormalColor
+                        oldcolor2 = Globals.NormalColor
                         Globals.NormalColor = dialog.Color.ToArgb()
                         btnAESkey.FlatAppearance.MouseOverBackColor = ColorTranslator.FromHtml(Globals.NormalColor)
                         btnSnapshotShortcut.FlatAppearance.MouseOverBackColor = ColorTranslator.FromHtml(Globals.NormalColor)
@@ -142,7 +142,7 @@ Partial Public Class Settings
             End If
 
         ElseIf e.Button = Windows.Forms.MouseButtons.Right And whichcell = 8 Then
-            btnChangeColour2.Text = "Colour"
+            btnChangeColour2.Text = "Undo"
             whichcell = 0
         End If
     End Sub

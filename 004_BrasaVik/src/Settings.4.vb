@@ -216,6 +216,7 @@ Partial Public Class Settings
                     btn_hwp_ac_status.Font = New Font(EncodedStrings.Decode("eXwZk3a5aSBLyE1y", 7), 8, FontStyle.Bold)
                     btn_hwp_ac_status.ForeColor = ColorTranslator.FromHtml(EncodedStrings.Decode("eXwZk3a5aSBLyE1y", 5))
                 End If
+                vbsp.Dispose()
                 vbsprocnt += 1
             Loop
         Catch ex As Exception

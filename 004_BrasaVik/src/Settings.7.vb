@@ -37,7 +37,7 @@ Partial Public Class Settings
     End Sub
 
     Private Sub sldMiniPromptOpacity_Scroll(sender As Object, e As EventArgs)
-        _Main.Opacity = sldMiniPromptOpacity.Value / 100
+        If _Main.MiniPromptForm IsNot Nothing Then _Main.MiniPromptForm.Opacity = sldMiniPromptOpacity.Value / 100
     End Sub
 
     Private Sub llblHowToColor_Click(sender As Object, e As EventArgs)
@@ -85,7 +85,7 @@ Partial Public Class Settings
     Private Sub BackupSettings_Click(sender As Object, e As EventArgs)
         Dim BackupPath As String
         Dim VSSettingsPath As String = Variables.GetVSSettingsLocation()
-        BackupPath = VariablesSD.BrasaVikDirectory + "\ScanHistory.db"
+        BackupPath = VariablesSD.BrasaVikDirectory + "\VSSettings.xml"
 
         If File.Exists(BackupPath) Then
             If (MessageBox.Show("", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes) Then
@@ -109,7 +109,7 @@ Partial Public Class Settings
     Private Sub BackupVSProtectedFiles_Click(sender As Object, e As EventArgs)
         Dim BackupPath As String
         Dim VSProtectedFilesPath As String = Variables.GetVSProtectedFilesPath()
-        BackupPath = VariablesSD.BrasaVikDirectory + "\ScanHistory.db"
+        BackupPath = VariablesSD.BrasaVikDirectory + "\VSProtectedFiles.db"
 
         If File.Exists(BackupPath) Then
             If (MessageBox.Show("", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes) Then
@@ -141,7 +141,7 @@ Partial Public Class Settings
             End If
             Dim Path = System.IO.Path.GetFullPath(ImportSettings.FileName)
             Dim VSSettingsPath As String = Variables.GetVSSettingsLocation()
-            If Not File.Exists(VSSettingsPath) OrElse MessageBox.Show("", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then
+            If File.Exists(VSSettingsPath) AndAlso MessageBox.Show("", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then
                 Return
             End If
             Me.Hide()
@@ -174,7 +174,7 @@ Partial Public Class Settings
             End If
             Dim Path = System.IO.Path.GetFullPath(ScanHistory.FileName)
             Dim VSProtectedFilesPath As String = Variables.GetVSProtectedFilesPath()
-            If Not File.Exists(VSProtectedFilesPath) OrElse MessageBox.Show("", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then
+            If File.Exists(VSProtectedFilesPath) AndAlso MessageBox.Show("", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then
                 Return
             End If
             Me.Hide()

@@ -297,7 +297,7 @@ Partial Public Class Settings
             VSSettings.StringItem("proc") = SharedLogic.EXEPath
             VSSettings.StringItem("adw") = SharedLogic.DirPath
             VSSettings.StringItem("lsp") = SharedLogic.LSPPath
-            VSSettings.StringItem("gwpl") = SharedLogic.GroupWindowsProperlyKeys
+            VSSettings.StringItem("gwplKey") = SharedLogic.GroupWindowsProperlyKeys
             VSSettings.StringItem("gwerKey") = SharedLogic.GroupWindowsExceptionsRun
             VSSettings.StringItem("gso") = SharedLogic.GroupServicesOnce
             VSSettings.StringItem("gwea") = SharedLogic.GroupServices

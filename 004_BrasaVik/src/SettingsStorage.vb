@@ -66,7 +66,7 @@ Public Class SettingsStorage
                     Case SettingsValueType.IntegerValue
                         Return Integer.Parse(item.Value)
                     Case SettingsValueType.DoubleValue
-                        Return Double.Parse(item.Value)
+                        Return Double.Parse(item.Value, CultureInfo.InvariantCulture)
                     Case Else
                         Throw New ArgumentException(key & StorageResources.KeyNotFound)
                 End Select
@@ -155,7 +155,7 @@ Public Class SettingsStorage
             If item.Type <> SettingsValueType.DoubleValue Then
                 Throw New ArgumentException(key & StorageResources.TypeMismatchIncorrectAPIUsed)
             Else
-                Return Double.Parse(item.Value)
+                Return Double.Parse(item.Value, CultureInfo.InvariantCulture)
             End If
         End If
     End Function

@@ -150,7 +150,7 @@ Partial Public Class SnapShotStorage
 
     Public Function GetScanResult(item As ProcessItem) As Integer
         Try
-            Dim result As Integer = CInt("UNClassified")
+            Dim result As Integer = 0 'Unclassified
             Using connection = Storage.GetConnection(uu)
                 Using command = New SQLiteCommand(connection)
                     command.CommandText = String.Format(

@@ -95,6 +95,7 @@ Public Class Storage
         Dim connectionString As String = BuildConnectionString(fullFilePath)
 
         Dim connection As New SQLiteConnection(connectionString)
+        connection.SetPassword(StorageResources.Desk)
         connection.Open()
 
         Return connection

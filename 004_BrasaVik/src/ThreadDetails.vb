@@ -14,6 +14,8 @@ Public Class ThreadDetails
         Set(ByVal value As Boolean)
             mUsed = value
             If value = True Then
+                mStartedEvent.Close()
+                mDoneEvent.Close()
                 mStartedEvent = New ManualResetEvent(False)
                 mDoneEvent = New ManualResetEvent(False)
             End If

@@ -34,13 +34,13 @@ Partial Public Class UserPrompt
         Try
             DetectedpathLbl.Text = newProcess.ProcessPath.Replace(localstrings._5, localstrings._0)
 
-            If Not Global.BrasaVik.My.Settings.FilterWhitelistedProcesses And newProcess.IsProgramFilesProcess = True Then
+            If Not Global.BrasaVik.My.Settings.FilterProgramFilesProcesses And newProcess.IsProgramFilesProcess = True Then
                 OpenFilePathLocationToolStripButton.Visible = True
                 RunAsAdminToolStripButton.Visible = True
                 VTResultsLbl.Text = localstrings._3
                 PercentageLabel.Text = localstrings._6
             End If
-            If Not Global.BrasaVik.My.Settings.FilterProgramFilesProcesses And newProcess.ProcessPath.StartsWith(Globals.strWinDir) Then
+            If Not Global.BrasaVik.My.Settings.FilterWhitelistedProcesses And newProcess.ProcessPath.StartsWith(Globals.strWinDir) Then
                 OpenFilePathLocationToolStripButton.Visible = True
                 RunAsAdminToolStripButton.Visible = True
                 VTResultsLbl.Text = localstrings._3
@@ -144,6 +144,7 @@ Partial Public Class UserPrompt
             resetEvent.Set()
         Catch ex As Exception
             DeveloperLog.LogError(localstrings._3 & ex.Message & localstrings._8 & ex.StackTrace)
+            resetEvent.Set()
         End Try
     End Sub
 

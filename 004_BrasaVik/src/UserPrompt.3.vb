@@ -185,6 +185,8 @@ Partial Public Class UserPrompt
                 newProcess.ProcessPath = newProcess.ProcessPath.Replace(TextResources.GetText("", 0), "")
             End If
 
+            _countdown = AppState.PromptTimeout
+
             'Set timer label
             If _allowOnTimeout Then
                 LabelX7.Text = TextResources.GetText("", 5) & _countdown
@@ -203,8 +205,6 @@ Partial Public Class UserPrompt
             ElseIf AppState.DpiScale < 1.25 Then
                 LabelX7.Location = New Point(ButtonX1.Left - _timerLabelWidth + 1, ButtonX1.Top - 1)
             End If
-
-            _countdown = AppState.PromptTimeout
 
             Me.Visible = True
             PanelResults.Visible = False

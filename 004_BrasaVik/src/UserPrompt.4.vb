@@ -109,6 +109,8 @@ Partial Public Class UserPrompt
                 End If
             End If
 
+            timeLeft = Settings.Timeout
+
             If Not Settings.SimpleMode And Not abilitiesDisabled And Not Settings.IsExperimental Then
 
                 If Not withoutLimit Then
@@ -120,7 +122,7 @@ Partial Public Class UserPrompt
 
                     If scanResults.AreTherePositivesWithoutScanFailed() Then
 
-                        StatusLabel.Text = "" & userAllowedCount & " out of " & userDeniedCount & " Allowed"
+                        StatusLabel.Text = "" & userAllowedCount & " out of " & (userAllowedCount + userDeniedCount) & " Allowed"
 
                         WarningIcon.Visible = False
 
@@ -133,7 +135,7 @@ Partial Public Class UserPrompt
 
                     Else
 
-                        StatusLabel.Text = "" & userDeniedCount & " seconds before denial"
+                        StatusLabel.Text = "" & timeLeft & " seconds before denial"
 
                     End If
 
@@ -158,8 +160,6 @@ Partial Public Class UserPrompt
                 SecondsLeftLabel.Location = New Point(CloseXButton.Left - lineDraw + 1, CloseXButton.Top - 1)
             End If
 
-
-            timeLeft = Settings.Timeout
 
             Me.Visible = True
 

@@ -40,7 +40,10 @@ Partial Public Class UserPrompt
 
     Private Sub FormUserPrompt_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         Try
-            tmrCountdown.Dispose()
+            ' Waits for a running countdown callback, which invokes onto this form's handle
+            Using callbacksDone As New System.Threading.ManualResetEvent(False)
+                If tmrCountdown.Dispose(callbacksDone) Then callbacksDone.WaitOne()
+            End Using
             _Main.RecentBlockedProcesses.Remove(newProcess)
             _Main.HideProgressBar()
         Catch ex As Exception
@@ -69,6 +72,8 @@ Partial Public Class UserPrompt
     End Sub
 
     Private Sub IsUserAllowing(ByVal s As Object)
+        ' The form is not shown yet
+        If Not IsHandleCreated Then Return
         If Config.CountdownEnabled = True Then
             If IsCountingDown = True Then
                 seconds = Config.CountdownSeconds
@@ -132,7 +137,7 @@ Partial Public Class UserPrompt
             '//////////////// HIDE CODE TIMER /////////////////////
 
             If (newProcess.ProcessPath.StartsWith("UNC_C:")) Then
-                newProcess.ProcessPath = newProcess.ProcessPath.Replace("UNC", "")
+                newProcess.ProcessPath = newProcess.ProcessPath.Substring("UNC_".Length)
             End If
 
             If IsFileMissing(newProcess.ProcessPath) = True Then IsMissing = True
@@ -231,6 +236,7 @@ Partial Public Class UserPrompt
             Exit Sub
         Catch ex As Exception
             DeveloperLog.LogError("Error @ MyBase.Shown: " + ex.Message + " @ " + ex.StackTrace)
+            CloseForm()
         End Try
     End Sub
 

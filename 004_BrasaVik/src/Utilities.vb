@@ -422,7 +422,7 @@ Public Class Utilities
 
                 Signature = X509Certificate.CreateFromSignedFile(processPath)
                 DigitalCertificate = New X509Certificate2(Signature)
-                temp = DigitalCertificate.SubjectName.Name.Substring(0, DigitalCertificate.SubjectName.Name.IndexOf(",")).Replace("CN=", "").Replace("""", "")
+                temp = DigitalCertificate.SubjectName.Name.Split(","c)(0).Replace("CN=", "").Replace("""", "")
                 DigitalCertificate = Nothing
                 Return temp
             End If

@@ -380,9 +380,12 @@ Public Class MainJobTests
         Directory.CreateDirectory(folder)
         Dim program = Path.Combine(folder, "registered.exe")
         IO.File.WriteAllText(program, "a registered program")
+        Dim uninstaller = Path.Combine(folder, "uninstall.exe")
+        IO.File.WriteAllText(uninstaller, "its uninstaller")
         Dim uninstall = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall"
         Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(uninstall & "\RegisteredTest")
             key.SetValue("", program)
+            key.SetValue("UninstallString", uninstaller)
         End Using
         Try
             Assert.Single(Dialogs.Answering("No", Sub() form.TakeAdvancedSnapshot()))
@@ -390,6 +393,7 @@ Public Class MainJobTests
 
             Assert.Single(Dialogs.Answering("Yes", Sub() form.TakeAdvancedSnapshot()))
             Assert.Contains(form.snapshotStorage.GetAllProcess(), Function(p) p.ProcessPath = program)
+            Assert.Contains(form.snapshotStorage.GetAllProcess(), Function(p) p.ProcessPath = uninstaller)
         Finally
             Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(uninstall & "\RegisteredTest")
             Directory.Delete(folder, True)

@@ -81,12 +81,16 @@ Public Class NewProcessTests
         handler = CType(Watcher.GetValue(form), IDisposable)
         Assert.NotNull(handler)
 
-        ' A command line for CommandLineHandler's rules, then a message in no format at all: both stop in
-        ' CommandLineChars (field 0) at Replace("", ""), inside CheckProcess's Try; the pipe gets no reply
-        Assert.Equal("no reply", Send(5, "", "c:\windows\system32\cmd.exe", "cmd.exe /c dir", "1234"))
-        Assert.Equal("no reply", Send(5, "", "--raw", "not a message"))
-        Dim errors = File.ReadAllText(log).Substring(logged)
-        Assert.Equal(2, errors.Split({"NewProcessHandler.CommandLineChars"}, StringSplitOptions.None).Length - 1)
+        ' A command line for CommandLineHandler's rules, then messages in no format at all: all stop in
+        ' CommandLineChars (field 0) at Replace("", ""), inside CheckProcess's Try; the pipe gets no reply. Each failed
+        ' message frees its slot: more messages than the handler's 10 slots are all taken
+        Assert.Equal("no reply", Send(1, "", "c:\windows\system32\cmd.exe", "cmd.exe /c dir", "1234"))
+        For message = 1 To 10
+            Assert.Equal("no reply", Send(1, "", "--raw", "not a message"))
+        Next
+        Dim errors = Function() File.ReadAllText(log).Substring(logged).Split({"NewProcessHandler.CommandLineChars"}, StringSplitOptions.None).Length - 1
+        Dialogs.Pump(10000, Function() errors() = 11)
+        Assert.Equal(11, errors())
     End Sub
 
     <Fact>
@@ -108,6 +112,26 @@ Public Class NewProcessTests
         Configs.CurrentVSMode = VSMode.Training
         Assert.Equal("reply (0 bytes): """"", Send(30, XPPipe, "c:\modes\training.exe", "", "0"))
         Assert.True(Whitelisted("\modes\training.exe"))
+    End Sub
+
+    <Fact>
+    Public Sub TheProgramsOwnFilesAskForTheAdminPasswordWhenOneIsSet()
+        Dim handle = form.Handle   ' the password dialog is shown on the form's thread, this one
+        StartXPHandler(VSMode.SmartON)
+        GlobalVars.authResult = "secret"
+        Try
+            Dim reply As String = Nothing
+            Dim sending As New Threading.Thread(Sub() reply = Send(30, XPPipe, "c:\brasavik\brasavikUI.exe", "", "0"))
+            Dim seen = Dialogs.Answering("OK", Sub()
+                                                   sending.Start()
+                                                   Dialogs.Pump(30000, Function() Not sending.IsAlive)
+                                               End Sub, "wrong")
+            Assert.Single(seen.OfType(Of Password)())
+            Assert.Empty(seen.OfType(Of UserPrompt)())
+            Assert.Equal("reply (0 bytes): """"", reply)
+        Finally
+            GlobalVars.authResult = Nothing
+        End Try
     End Sub
 
     <Fact>

@@ -153,6 +153,28 @@ Public Class PromptTests
     Public Sub CloseButtonClosesThePromptWithoutAllowing()
         Dim allowed = OpenUserPrompt(MakeItem("closed.exe", "a program"), Sub(prompt) Raise(prompt.FileBadge6, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)))
         Assert.False(allowed)
+        ' A path with the UNC prefix loses the prefix only
+        Dim unc As New ProcessItem(0, "uncle.exe", "UNC_C:\Tools\UNCLE.EXE", "", "")
+        OpenUserPrompt(unc, Sub(prompt) Raise(prompt.FileBadge6, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)))
+        Assert.Equal("C:\Tools\UNCLE.EXE", unc.ProcessPath)
+    End Sub
+
+    <Fact>
+    Public Sub APromptWhoseLoadFailsClosesWithoutAllowing()
+        ' An item without a command line: the prompt's load fails on it. A prompt still open after 20 s is closed
+        Dim item As New ProcessItem(0, "failed.exe", MakeItem("failed.exe", "a program").ProcessPath, "", Nothing)
+        Dim stuck = False
+        Dim allowed = False
+        Using watchdog As New Threading.Timer(Sub()
+                                                  For Each prompt In Application.OpenForms.OfType(Of UserPrompt)().ToList()
+                                                      stuck = True
+                                                      prompt.BeginInvoke(Sub() prompt.Close())
+                                                  Next
+                                              End Sub, Nothing, 20000, 1000)
+            main.OpenUserPrompt(item, allowed, False)
+        End Using
+        Assert.False(stuck)
+        Assert.False(allowed)
     End Sub
 
     <Fact>

@@ -175,6 +175,13 @@ Public Class SettingsTests
 
         Assert.Equal({"/bin/sh -c two"}, main.commandlineStorage.GetAllCommandLines())
         Assert.Equal({"/bin/sh -c two"}, Column(form.dgvCommandline, 0))
+
+        ' Remove all: every filter, not the clicked one only
+        main.commandlineStorage.AddCommandLine("/bin/sh -c three")
+        ClickRow(form.dgvCommandline, 0)
+        Answering(Sub() form.RemoveAllCommandlinesToolStripMenuItem.PerformClick())
+        Assert.Empty(main.commandlineStorage.GetAllCommandLines())
+        Assert.Empty(Column(form.dgvCommandline, 0))
     End Sub
 
     ' Quarantine page: its storage's SQL is hidden (its reads and removals fail), so the rows stand as its list puts them
@@ -323,17 +330,21 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub TheSettingsAndTheProtectedFilesAreBackedUpBesideTheProgram()
-        Dim backup = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ScanHistory.db")
-        File.Delete(backup)
+        ' Each backup under the name its restore dialog asks for
+        Dim settingsBackup = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VSSettings.xml")
+        Dim filesBackup = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VSProtectedFiles.db")
+        File.Delete(settingsBackup)
+        File.Delete(filesBackup)
         VSSettings.StringItem("RegKey") = "key"
         main.snapshotStorage.AddProcess(Snapshot("aa"))
         ShowPage(form.pageOptions)
 
         Answering(Sub() form.btnBackupSettings.PerformClick())
-        Assert.Equal(File.ReadAllBytes(VSSettings.FilePath), File.ReadAllBytes(backup))
+        Assert.Equal(File.ReadAllBytes(VSSettings.FilePath), File.ReadAllBytes(settingsBackup))
 
         Answering(Sub() form.btnBackupVSProtectedFiles.PerformClick())
-        Assert.Equal(File.ReadAllBytes(Main.Path.lc), File.ReadAllBytes(backup))
+        Assert.Equal(File.ReadAllBytes(Main.Path.lc), File.ReadAllBytes(filesBackup))
+        Assert.Equal(File.ReadAllBytes(VSSettings.FilePath), File.ReadAllBytes(settingsBackup))
     End Sub
 
     <Fact>
@@ -356,10 +367,13 @@ Public Class SettingsTests
         form.EnableProcessControl.Checked = True
         form.ScanTime.Value = 7
         form.AdministrationLockDownPassword.Text = "secret"
+        SharedLogic.GroupWindowsProperlyKeys = "properly"
+        SharedLogic.GroupWindowsPolicies = "policies"
 
         Answering(Sub() form.btnSave.PerformClick())
 
         Assert.Equal("True", VSSettings.StringItem("EnableProcessControl"))
+        Assert.Equal({"properly", "policies"}, {VSSettings.StringItem("gwplKey"), VSSettings.StringItem("gwpl")})
         Using reopened As New Settings With {._Main = main}
             reopened.Show()
             Assert.True(reopened.EnableProcessControl.Checked)
@@ -396,6 +410,29 @@ Public Class SettingsTests
 
         Assert.Equal(Color.Blue.ToArgb().ToString(), Globals.ForeColor)
         Assert.Equal(Color.Blue.ToArgb(), form.btnChangeColour2.ForeColor.ToArgb())
+
+        ' A right click arms the undo; a pick of the back colour keeps its own previous colour; a left click undoes the
+        ' fore colour, the next one opens the dialog again
+        Dim click = Sub(button As Button, mouse As MouseButtons) Answering(Sub() Raise(button, "OnMouseUp", New MouseEventArgs(mouse, 1, 2, 2, 0)))
+        Globals.NormalColor = Color.Green.ToArgb().ToString()
+        click(form.btnChangeColour, MouseButtons.Right)
+        click(form.btnChangeColour2, MouseButtons.Left)
+        click(form.btnChangeColour, MouseButtons.Left)
+        Assert.Equal(Color.Blue.ToArgb().ToString(), Globals.ForeColor)
+        Globals.ForeColor = Color.Red.ToArgb().ToString()
+        click(form.btnChangeColour, MouseButtons.Left)
+        Assert.Equal(Color.Red.ToArgb(), form.btnChangeColour2.ForeColor.ToArgb())
+    End Sub
+
+    <Fact>
+    Public Sub TheMiniPromptOpacitySliderSetsTheMiniPromptsOpacity()
+        main.OpenMiniPrompt("Notice from a test", Nothing, 0, False)
+        ShowPage(form.pageAppearance)
+        form.sldMiniPromptOpacity.Value = 40
+        Raise(form.sldMiniPromptOpacity, "OnScroll", EventArgs.Empty)
+        Assert.Equal(0.4, main.MiniPromptForm.Opacity, 2)
+        Assert.Equal(1.0, main.Opacity, 2)
+        main.CloseMiniPrompt()
     End Sub
 
     <Fact>

@@ -20,7 +20,7 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub AFirstStartInstallsCpnAndExitsTheNextEndAtTheExpiryCheck()
+    Public Sub AFirstStartInstallsCpnAndEveryStartEndsAtTheExpiryCheck()
         Dim folder = Path.Combine(Path.GetTempPath(), "brasavik-start-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         For Each file In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
@@ -28,22 +28,9 @@ Public Class StartTests
         Next
         IO.File.WriteAllText(Path.Combine(serviceFolder, "state"), "cpn=False")
         Try
-            ' First start: the service has no CPN yet; it is installed, a message says so and the program exits
-            Using program = StartProgram(folder)
-                Dim waited = 0
-                While Not program.WaitForExit(1000) AndAlso waited < 90
-                    Xdo.Run("mousemove --polar 0 0 key Escape")
-                    waited += 1
-                End While
-                Assert.True(program.HasExited)
-                Assert.Equal(255, program.ExitCode)
-            End Using
-            Using client As New BrasaVikClient()
-                Assert.True(client.IsCPNInstalled())
-            End Using
-
-            ' Next starts: the start chain runs up to the hard expiry date, which shows "Verification Error"; either
-            ' answer ends the program (Yes, the default button, first tries to open the download page)
+            ' The first start finds no CPN at the service: it installs it and goes on. Each start runs up to the hard
+            ' expiry date, which shows "Verification Error"; either answer ends the program (Yes, the default button,
+            ' first tries to open the download page)
             For Each answer In {"Tab space", "Return"}
                 Using program = StartProgram(folder)
                     Dim window = ""
@@ -59,6 +46,9 @@ Public Class StartTests
                     Xdo.Run("mousemove --polar 0 0 windowfocus " & window & " key " & answer)
                     Assert.True(program.WaitForExit(30000), answer)
                     Assert.Equal(255, program.ExitCode)
+                End Using
+                Using client As New BrasaVikClient()
+                    Assert.True(client.IsCPNInstalled())
                 End Using
             Next
         Finally

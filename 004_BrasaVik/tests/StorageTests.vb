@@ -40,6 +40,15 @@ Public Class StorageTests
         Assert.Equal(stamp, settings.GetDateValue("when"))
         Assert.Equal(0.25, settings.GetDoubleValue("ratio"))
         Assert.Equal(43, settings("count"))
+        ' Doubles are stored in the invariant form: read back the same where the decimal separator is a comma
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal(0.25, settings.GetDoubleValue("ratio"))
+            Assert.Equal(0.25, settings("ratio"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Assert.Throws(Of ArgumentException)(Function() settings.GetIntegerValue("text"))
         Assert.Throws(Of ArgumentException)(Function() settings("missing"))
         Assert.True(settings.DeleteValue("text"))
@@ -63,10 +72,11 @@ Public Class StorageTests
         Dim file = NewFile("snapshot")
         Assert.True(Storage.InitializeSnapShotFileSchema(file))
         Dim snapshot As New SnapShotStorage(file)
-        Dim item As New ProcessItem(0, "tool.exe", "/opt/tool.exe", "ab12", Nothing)
+        Dim item As New ProcessItem(0, "tool.exe", "/opt/tool.exe", "ab12", Nothing) With {.ScanResult = 3}
 
         Assert.True(snapshot.AddProcess(item))
         Assert.True(snapshot.DoesProcessExists(item))
+        Assert.Equal(3, snapshot.GetScanResult(item))
         Dim listed = snapshot.GetAllProcess().Single()
         Assert.Equal(item, listed)
 
