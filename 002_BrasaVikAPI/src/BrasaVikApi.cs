@@ -365,7 +365,14 @@ namespace BrasaVik.API
             using (HttpWebResponse response = CreateRequest(uri, "PUT", data).GetResponse(false))
             {
                 ProcessWebException(response);
-                result = Conversion<T>(response);
+                if (response.StatusCode == HttpStatusCode.NoContent)
+                {
+                    result = default(T);
+                }
+                else
+                {
+                    result = Conversion<T>(response);
+                }
             }
 
             return result;
@@ -394,7 +401,7 @@ namespace BrasaVik.API
                 return default(T);
             }
 
-            if (response.ContentLength < 0)
+            if (response.ContentLength == 0)
             {
                 return default(T);
             }
@@ -415,6 +422,13 @@ namespace BrasaVik.API
             HttpWebRequest httpWebRequest = (HttpWebRequest) WebRequest.Create(requesUri);
             httpWebRequest.Method = method;
             httpWebRequest.Timeout = 3000;
+            if (!String.IsNullOrEmpty(_accessToken))
+            {
+                httpWebRequest.Headers.Add("Authorization", "Bearer " + this._accessToken);
+            }
+
+            httpWebRequest.UserAgent = UserAgent + " BrasaVik 7";
+
             if (data != null)
             {
                 httpWebRequest.ContentType = "application/json";
@@ -425,13 +439,6 @@ namespace BrasaVik.API
                     requestStream.Write(bytes, 0, bytes.Length);
                 }
             }
-
-            if (!String.IsNullOrEmpty(_accessToken))
-            {
-                httpWebRequest.Headers.Add("Authorization", "Bearer " + this._accessToken);
-            }
-
-            httpWebRequest.UserAgent = UserAgent + " BrasaVik 7";
 
             return httpWebRequest;
         }

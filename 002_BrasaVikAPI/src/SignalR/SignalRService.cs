@@ -20,6 +20,7 @@ namespace BrasaVik.API.SignalR
         private HubConnection hubConnection;
         
         private bool isDisposing;
+        private bool isDisconnected;
         private bool doStopReconnecting = true;
         private string machineId;
         private string token;
@@ -38,6 +39,7 @@ namespace BrasaVik.API.SignalR
         {
             this.machineId = machineId;
             this.token = token;
+            isDisconnected = false;
             
             try
             {
@@ -59,6 +61,7 @@ namespace BrasaVik.API.SignalR
 
         public void Disconnect()
         {
+            isDisconnected = true;
             doStopReconnecting = false;
             if (hubConnection != null && hubConnection.State != ConnectionState.Disconnected)
             {
@@ -71,13 +74,13 @@ namespace BrasaVik.API.SignalR
         private async Task OnConnectionStateChanged()
         {
             doStopReconnecting = false;
-            while (!isDisposing && hubConnection != null && hubConnection.State != ConnectionState.Connected)
+            while (!isDisposing && !isDisconnected && hubConnection != null && hubConnection.State != ConnectionState.Connected)
             {
-                if (hubConnection != null && hubConnection.State != ConnectionState.Disconnected)
+                if (hubConnection.State != ConnectionState.Disconnected)
                 {
                     hubConnection.Stop(TimeSpan.FromSeconds(3));
-                    hubConnection.Dispose();
                 }
+                hubConnection.Dispose();
                 Connect(this.machineId, this.token);
                 
                 await Task.Delay(5000);
