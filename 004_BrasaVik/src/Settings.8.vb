@@ -257,10 +257,6 @@ Partial Public Class Settings
 
             btnRemoveSelected.Text = ""
 
-            If dgUserLog.Rows.Count > 0 Then
-                btnRemoveSelected.Visible = True
-            End If
-
             tbAction.Visible = False
             lbAlert.Text = ""
         Else
@@ -294,6 +290,10 @@ Partial Public Class Settings
         For Each item As UserLogItem In UserDatabase.GetUserLogs(CurrentUserSid())
             dgUserLog.Rows.Add(item.DateTime, item.Action, item.Process, item.Path, item.Hash)
         Next
+
+        If detailedView AndAlso dgUserLog.Rows.Count > 0 Then
+            btnRemoveSelected.Visible = True
+        End If
 
         dgUserLog.Sort(dgUserLog.Columns(0), ComponentModel.ListSortDirection.Descending)
         dgUserLog.ClearSelection()

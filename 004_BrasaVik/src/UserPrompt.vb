@@ -236,7 +236,7 @@ Partial Public Class UserPrompt
             Exit Sub
         Catch ex As Exception
             DeveloperLog.LogError("Error @ MyBase.Shown: " + ex.Message + " @ " + ex.StackTrace)
-            CloseForm()
+            If Not Visible Then CloseForm() ' No prompt was shown: no decision is left open
         End Try
     End Sub
 
