@@ -412,13 +412,16 @@ Public Class SettingsTests
         Assert.Equal(Color.Blue.ToArgb(), form.btnChangeColour2.ForeColor.ToArgb())
 
         ' A right click arms the undo; a pick of the back colour keeps its own previous colour; a left click undoes the
-        ' fore colour, the next one opens the dialog again
+        ' fore colour, the back colour's undo restores its own, and the next click opens the dialog again
         Dim click = Sub(button As Button, mouse As MouseButtons) Answering(Sub() Raise(button, "OnMouseUp", New MouseEventArgs(mouse, 1, 2, 2, 0)))
         Globals.NormalColor = Color.Green.ToArgb().ToString()
         click(form.btnChangeColour, MouseButtons.Right)
         click(form.btnChangeColour2, MouseButtons.Left)
         click(form.btnChangeColour, MouseButtons.Left)
         Assert.Equal(Color.Blue.ToArgb().ToString(), Globals.ForeColor)
+        click(form.btnChangeColour2, MouseButtons.Right)
+        click(form.btnChangeColour2, MouseButtons.Left)
+        Assert.Equal(Color.Green.ToArgb(), form.btnChangeColour.FlatAppearance.MouseOverBackColor.ToArgb())
         Globals.ForeColor = Color.Red.ToArgb().ToString()
         click(form.btnChangeColour, MouseButtons.Left)
         Assert.Equal(Color.Red.ToArgb(), form.btnChangeColour2.ForeColor.ToArgb())
