@@ -912,7 +912,7 @@ end1:
                     AlertOnly = True
                 End If
 
-                If GlobalVars.EnableSystemProcessRestrictions AndAlso parentPath.StartsWith(System.Environment.GetFolderPath(Environment.SpecialFolder.Windows).ToLower) Then
+                If GlobalVars.EnableSystemProcessRestrictions AndAlso parentPath.StartsWith(Globals.strWinDir) Then
                     AlertOnly = True
                 End If
             End If
