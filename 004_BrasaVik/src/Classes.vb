@@ -41,7 +41,7 @@ Public Enum RegistrationResult As Integer
     ServerReponseError = 4
 End Enum
 
-' Main.6 names this enum as Global.VSMode, so it stands in the global namespace.
+' Main.Modes names this enum as Global.VSMode, so it stands in the global namespace.
 Namespace Global
 
 <DataContract()>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Licence, trial and appearance state of the program (Main.4, Settings).
+''' Licence, trial and appearance state of the program (Main.Shown, Settings).
 ''' </summary>
 Public NotInheritable Class Globals
 
@@ -64,7 +64,7 @@ Public NotInheritable Class Globals
     End Property
 
     ''' <summary>
-    ''' Settings.7 names the fore colour so
+    ''' Settings.Options names the fore colour so
     ''' </summary>
     Public Shared Property ForeColour As String
         Get
@@ -76,7 +76,7 @@ Public NotInheritable Class Globals
     End Property
 
     ''' <summary>
-    ''' Settings of a first run: the trial query is asked once the trial has run for a while (Main.4)
+    ''' Settings of a first run: the trial query is asked once the trial has run for a while (Main.Shown)
     ''' </summary>
     Public Shared Sub ApplyFirstRunSettings()
         FirstRun = False
@@ -94,7 +94,7 @@ Public NotInheritable Class Globals
 End Class
 
 ''' <summary>
-''' Snapshot, scan and system variables (Main.8, Settings).
+''' Snapshot, scan and system variables (Main.Snapshot, Settings).
 ''' </summary>
 Public NotInheritable Class Variables
 
@@ -141,14 +141,14 @@ Public NotInheritable Class Setting
 End Class
 
 ''' <summary>
-''' The current protection mode (Main.6).
+''' The current protection mode (Main.Modes).
 ''' </summary>
 Public NotInheritable Class Configs
     Public Shared CurrentVSMode As VSMode
 End Class
 
 ''' <summary>
-''' Holder of hidden texts (Main.8): it decodes nothing.
+''' Holder of hidden texts (Main.Snapshot): it decodes nothing.
 ''' </summary>
 Public NotInheritable Class Prefix
     Public Const BodyText8 As String = ""

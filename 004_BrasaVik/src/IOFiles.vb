@@ -1,5 +1,5 @@
 ''' <summary>
-''' File helper the Main form keeps an instance of (Main.2); no member of it is called.
+''' File helper the Main form keeps an instance of (Main.Fields); no member of it is called.
 ''' </summary>
 Public Class IOFiles
 End Class

@@ -15,7 +15,7 @@ Partial Public Class Main
         msSwitchAutoActivate As System.Windows.Forms.ToolStripMenuItem
     Friend bgHide1, bgShow1, bgShow3 As System.Windows.Forms.ToolStripSeparator
 
-    ' Controls of the 2.0 start-up (Main.4)
+    ' Controls of the 2.0 start-up (Main.Shown)
     Friend VS_StatusLB, VS_LicensedTo, TrialDaysLB As System.Windows.Forms.Label
     Friend VS_ShieldPB, WelcomeCorner As System.Windows.Forms.PictureBox
     Friend WSPN, SSPN, ASPN, AutoLearnPN, SCHEDPN, SLDPN As System.Windows.Forms.Panel

@@ -3,7 +3,7 @@ Imports System.IO
 Partial Public Class Main
     Inherits System.Windows.Forms.Form
 
-    ' State of the tray menu, the shield and the timers (Main.7)
+    ' State of the tray menu, the shield and the timers (Main.Tray)
     Friend eh, eo, fr, fy, ey, ex, fc, fe As Boolean
     Friend dx, dw, dm, eu, ff As Integer
     Friend fb As Integer = 60

@@ -3,7 +3,7 @@
 ''' </summary>
 Public Module MainGlobals
 
-    ' Start-up (Main.3)
+    ' Start-up (Main.Load)
     Public MODE_DEV_LOCKED As Boolean = False
     Public MODE_DEV As String = ""
     Public MODE_PREF As Integer = VSMode.SmartOFF
@@ -14,7 +14,7 @@ Public Module MainGlobals
     Public READY_FOR_APP As Boolean = False
     Public DPI_SCALE As Single = 1.0F
 
-    ' Settings stored when the form closes (Main.5)
+    ' Settings stored when the form closes (Main.Monitor)
     Public power_proc_flag As Boolean
     Public power_proc_interval As Integer
     Public power_proc_delay As Integer
@@ -29,7 +29,7 @@ Public Module MainGlobals
     Public ReadOnly VersionString As String = SystemInfo.WindowsVersion
     Public ReadOnly WindowsVersion As String = SystemInfo.WindowsVersion
 
-    ' Monitoring (Main.5)
+    ' Monitoring (Main.Monitor)
     Public last_cmd_line_param As String
     Public extExpiredTime As Integer
     Public quick_exit_flag As Boolean
@@ -40,7 +40,7 @@ Public Module MainGlobals
     Public smart_trigger_flag As Boolean
     Public smart_allowed_flag As Boolean
 
-    ' Mode, window and menu (Main.6)
+    ' Mode, window and menu (Main.Modes)
     Public LastVSMode As VSMode
     Public ConflictModeEnabled As Boolean
     Public PopupIsOpen As Boolean
@@ -89,7 +89,7 @@ Public Module MainGlobals
     Public Const BROWSER_YANDEX As String = "yandex"
     Public Const BROWSER_COMODODRAGON As String = "dragon"
 
-    ' The same browsers, numbered (Main.5 compares the foreground process with each)
+    ' The same browsers, numbered (Main.Monitor compares the foreground process with each)
     Public Const browser_proc_1 As String = BROWSER_MOZILLA
     Public Const browser_proc_2 As String = BROWSER_IEXPLORE
     Public Const browser_proc_3 As String = BROWSER_CHROME
@@ -150,7 +150,7 @@ Public Module MainGlobals
     Public Const CHECK_INTERNET_MESSAGE As String = ""
     Public Const SOMETHING_WENT_WRONG_MESSAGE As String = ""
 
-    ' Setting keys (Utilities); Main.4 stores the machine name and the fingerprint under the same keys
+    ' Setting keys (Utilities); Main.Shown stores the machine name and the fingerprint under the same keys
     Public Const SETTING_OS_VERSION As String = "SETTING_OS_VERSION"
     Public Const SETTING_UKEY As String = "MachineName"
     Public Const SETTING_HARDWARE_FINGERPRINT As String = "HardwarePrintScan"

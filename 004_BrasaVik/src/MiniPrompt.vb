@@ -20,7 +20,7 @@ Public Class MiniPrompt
     ' Seconds before the prompt closes on its own
     Public Const DefaultTimeOutValue As Integer = 60
 
-    ' The message label (Main.4 names it so)
+    ' The message label (Main.Shown names it so)
     Public ReadOnly Property PromptLB As Label
         Get
             Return MainMessageLabel

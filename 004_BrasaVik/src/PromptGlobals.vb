@@ -71,7 +71,7 @@ Public NotInheritable Class TextResources
         Return text
     End Function
 
-    ' Settings.2's texts: shown texts, hidden
+    ' Settings.Window's texts: shown texts, hidden
     Public Const Message2 As String = "", Message3 As String = "", Message4 As String = "", Message6 As String = "", Message13 As String = "", Menu8 As String = ""
 End Class
 
@@ -86,7 +86,7 @@ Public NotInheritable Class LocalSettings
 End Class
 
 ''' <summary>
-''' The prompt's globals (UserPrompt.5). The Trusted* paths are not known: each is its own name, so none matches a path.
+''' The prompt's globals (UserPrompt.Actions). The Trusted* paths are not known: each is its own name, so none matches a path.
 ''' </summary>
 Public Module PromptGlobals
     Public Const TrustedVMwareTools = "TrustedVMwareTools", TrustedSysErrorLog = "TrustedSysErrorLog", TrustedSysInstall = "TrustedSysInstall",

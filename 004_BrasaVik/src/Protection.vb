@@ -1,5 +1,5 @@
 ''' <summary>
-''' Protection set-up done while the Main form loads (Main.3).
+''' Protection set-up done while the Main form loads (Main.Load).
 ''' </summary>
 Public NotInheritable Class Protection
 
@@ -45,7 +45,7 @@ Public NotInheritable Class Versions
 End Class
 
 ''' <summary>
-''' Leaves nothing behind when the program has to exit (Main.4): the tray icon goes.
+''' Leaves nothing behind when the program has to exit (Main.Shown): the tray icon goes.
 ''' </summary>
 Public NotInheritable Class BrasaVikRemover
     Public Shared Sub Dispose()

@@ -162,7 +162,7 @@ Partial Public Class Settings
     Private ReadOnly PathTextBox9 As Func(Of TextBox) = Function() PathBox9
     Private ReadOnly PathTextBox10 As Func(Of TextBox) = Function() PathBox10
 
-    ' Settings.13's colour pickers name the buttons of Settings.14's pickers so
+    ' The colour pickers of Settings.ColorPickers name the buttons of the pickers in Settings.Colours so
     Private ReadOnly __n1246ef055d9bf4ab1c844b12 As Func(Of Button) = Function() btnChangeColour2
     Private ReadOnly __nb5fdde87a1d6c03ded5f13b9 As Func(Of Button) = Function() btnChangeColour
     Private ReadOnly __n526f1cb6170704566e25d4b8 As Func(Of Button) = Function() btnChangeColour2
@@ -465,7 +465,7 @@ Partial Public Class Settings
         Opacity = 1
     End Sub
 
-    ' Each scan option of Settings.7 is kept in VSSettings under its box's name
+    ' Each scan option of Settings.Options is kept in VSSettings under its box's name
     Private ReadOnly UpdateScan As Action = Sub() VSSettings.BooleanItem(NameOf(rcbScan)) = rcbScan.Checked
     Private ReadOnly UpdateLog As Action = Sub() VSSettings.BooleanItem(NameOf(rcbLog)) = rcbLog.Checked
     Private ReadOnly UpdateIncludeEMAILS As Action = Sub() VSSettings.BooleanItem(NameOf(rcbIncludeEMAILS)) = rcbIncludeEMAILS.Checked
@@ -481,7 +481,7 @@ Partial Public Class Settings
     Private ReadOnly UpdateStartBrasaVikWithWindows As Action = Sub() _Main.BrasaVikService.AutoStartWithWindows(rcbStartBrasaVikWithWindows.Checked)
 
     ''' <summary>
-    ''' Writes a value under the program's key of the current user (Settings.15's detection counter).
+    ''' Writes a value under the program's key of the current user (Settings.Grids's detection counter).
     ''' </summary>
     Private Sub RegW(name As String, value As Object)
         Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\" & Application.ProductName).SetValue(name, value)
@@ -494,7 +494,7 @@ Partial Public Class Settings
     ' What other parts of the program read from the settings
 
     ''' <summary>
-    ''' The prefix that registry paths use for the system drive (Main.8), lower case.
+    ''' The prefix that registry paths use for the system drive (Main.Snapshot), lower case.
     ''' </summary>
     Public Const SystemRootPath As String = "%systemdrive%\"
 

@@ -5,7 +5,7 @@ Imports System.Security.Principal
 ' or object that does its work; what no other part does is written here. Hidden-text holders decode nothing.
 
 ''' <summary>
-''' Page and startup state of the settings window (Settings.2).
+''' Page and startup state of the settings window (Settings.Window).
 ''' </summary>
 Public NotInheritable Class AppSettings
     Public Shared StartupComplete As Boolean
@@ -45,7 +45,7 @@ Public NotInheritable Class AppSettings
 End Class
 
 ''' <summary>
-''' Registration, network whitelist and prompt state (Settings.9, Settings.10, UserPrompt.3).
+''' Registration, network whitelist and prompt state (Settings.Pages, Settings.Registration, UserPrompt.Results).
 ''' </summary>
 Public NotInheritable Class AppState
     Public Shared BuiltInNetWhitelist01, BuiltInNetWhitelist02, BuiltInNetWhitelist03, BuiltInNetWhitelist04, BuiltInNetWhitelist05, BuiltInNetWhitelist06,
@@ -108,7 +108,7 @@ Public NotInheritable Class AppState
 End Class
 
 ''' <summary>
-''' Folders of the program (Settings.9, Settings.10, Settings.7): its own folder.
+''' Folders of the program (Settings.Pages, Settings.Registration, Settings.Options): its own folder.
 ''' </summary>
 Public NotInheritable Class AppPaths
     Public Shared Function DataFolder() As String
@@ -137,7 +137,7 @@ Public NotInheritable Class VariablesSD
 End Class
 
 ''' <summary>
-''' Protection state that a reset clears (Settings.6).
+''' Protection state that a reset clears (Settings.Paths).
 ''' </summary>
 Public NotInheritable Class ShieldState
     Public Shared Barrel As Object
@@ -146,7 +146,7 @@ Public NotInheritable Class ShieldState
 End Class
 
 ''' <summary>
-''' The user log and the snapshot of the running Main form (Settings.6, Settings.9).
+''' The user log and the snapshot of the running Main form (Settings.Paths, Settings.Pages).
 ''' </summary>
 Public NotInheritable Class UserDatabase
     Public Const NULL_STR As String = ""
@@ -175,7 +175,7 @@ Public NotInheritable Class UserLog
 End Class
 
 ''' <summary>
-''' Snapshot changes of Settings.14 and Settings.15: the snapshot is Main's snapshot storage; a denied hash is
+''' Snapshot changes of Settings.Colours and Settings.Grids: the snapshot is Main's snapshot storage; a denied hash is
 ''' kept as a denied entry of the user log.
 ''' </summary>
 Public NotInheritable Class CommonDb
@@ -204,7 +204,7 @@ Public NotInheritable Class DatabaseManager
 End Class
 
 ''' <summary>
-''' Colours of the window's buttons and panels (Settings.12), as HTML colour texts.
+''' Colours of the window's buttons and panels (Settings.Theme), as HTML colour texts.
 ''' </summary>
 Public NotInheritable Class UIColors
     Public Shared FormPanelBackground, FormPanelSecondaryAccentText, FormButtonBackground, FormButtonText, FormButtonSelectedBackground,
@@ -212,7 +212,7 @@ Public NotInheritable Class UIColors
 End Class
 
 ''' <summary>
-''' Process names that Settings.4 looks for: hidden names, so each is its own identifier.
+''' Process names that Settings.VerifyButtons looks for: hidden names, so each is its own identifier.
 ''' </summary>
 Public NotInheritable Class ProcessNames
     Public Const Firefox = "Firefox", Outlook = "Outlook", Thunderbird = "Thunderbird", InternetExplorer = "InternetExplorer", Superfish = "Superfish",
@@ -280,7 +280,7 @@ Public NotInheritable Class SharedLogic
 End Class
 
 ''' <summary>
-''' Licence synchronisation after a registration (Settings.10): the licence server is asked again.
+''' Licence synchronisation after a registration (Settings.Registration): the licence server is asked again.
 ''' </summary>
 Public NotInheritable Class LicenseSync
     Public Shared Sub Run()
@@ -290,7 +290,7 @@ Public NotInheritable Class LicenseSync
 End Class
 
 ''' <summary>
-''' Rescan after the window closed (Settings.2): the running processes are taken into the snapshot again.
+''' Rescan after the window closed (Settings.Window): the running processes are taken into the snapshot again.
 ''' </summary>
 Public NotInheritable Class ProcessScan
     Public Shared Sub GetProcesses()
@@ -299,7 +299,7 @@ Public NotInheritable Class ProcessScan
 End Class
 
 ''' <summary>
-''' Colours of Settings.13's pickers: highlight (im) and background (ip), as Globals keeps them.
+''' Colours of the pickers in Settings.ColorPickers: highlight (im) and background (ip), as Globals keeps them.
 ''' </summary>
 Friend NotInheritable Class q
     Public Shared Property im As String
@@ -353,7 +353,7 @@ End Class
 
 Namespace My
     ''' <summary>
-    ''' Texts of Settings.15: shown or compared texts are ""; the registry value name is its identifier.
+    ''' Texts of Settings.Grids: shown or compared texts are ""; the registry value name is its identifier.
     ''' </summary>
     Friend NotInheritable Class Strings
         Public Const Detected = "", Allowed = "", Denied = "", ProcessDenied = "", ProcessAllowed = "", FileDetected = "", FileHash = "",

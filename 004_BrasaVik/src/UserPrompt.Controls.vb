@@ -1,6 +1,6 @@
 Imports System.IO
 
-' The prompt's versions name the controls of the one layout (UserPrompt.2.Designer) differently: each name is joined
+' The prompt's versions name the controls of the one layout (UserPrompt.InitializeComponent) differently: each name is joined
 ' here to the control that does its job; names no control of the layout stands for are controls of their own, not shown.
 Partial Public Class UserPrompt
     Inherits System.Windows.Forms.Form
@@ -82,7 +82,7 @@ Partial Public Class UserPrompt
         AddHandler FileBadge5.MouseLeave, AddressOf pictureBoxAllowForThisSessionMouseLeave
     End Sub
 
-    ''' <summary>UserPrompt.4's name for the VirusTotal report of UserPrompt.2.</summary>
+    ''' <summary>UserPrompt.Show's name for the VirusTotal report of UserPrompt.VirusTotal.</summary>
     Private ReadOnly Property scanResults As Report
         Get
             Return If(vtReport, New Report)

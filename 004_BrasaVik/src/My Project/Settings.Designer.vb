@@ -1,5 +1,5 @@
 '------------------------------------------------------------------------------
-' My.Settings: the VirusTotal and prompt settings UserPrompt.2 uses. DPI and PromptSelection are the settings
+' My.Settings: the VirusTotal and prompt settings UserPrompt.VirusTotal uses. DPI and PromptSelection are the settings
 ' window's DpiScale and LastPromptResult.
 '------------------------------------------------------------------------------
 
