@@ -1,19 +1,13 @@
 Partial Public Class Main
     Inherits System.Windows.Forms.Form
 
-    ' The versions of this form name the same controls differently; each name below is set to the one object.
-    Friend TrayIcon, TrayNotifyIcon As System.Windows.Forms.NotifyIcon
+    ' The versions of this form name some controls twice; each second name below is set to the one object.
+    Friend TrayNotifyIcon As System.Windows.Forms.NotifyIcon
     Friend ModeToolTip As System.Windows.Forms.ToolTip
-    Friend BlinkTimer, LockDownTimer As System.Windows.Forms.Timer
-    Friend WithEvents BackgroundWorkerAfterVSLoads, BackgroundWorkerSyncSnapshot As System.ComponentModel.BackgroundWorker
-    Friend bgBrasaVik3, Mode_PictureBox, ProtectionMode_Panel As System.Windows.Forms.PictureBox
-    Friend ZeroPoint_Panel, StatusPanel As System.Windows.Forms.Label
-    Friend WithEvents DisableToolStripMenuItem, TrainingModeOnToolStripMenuItem, IgnorePossibleMaliciousProcessesToolStripMenuItem,
-        AutomaticDetectionToolStripMenuItem, AlwaysOnToolStripMenuItem, AutoReactivateToolStripMenuItem,
-        msVSStatus, msOptions, bgShow2 As System.Windows.Forms.ToolStripMenuItem
+    Friend bgBrasaVik3 As System.Windows.Forms.PictureBox
+    Friend StatusPanel As System.Windows.Forms.Label
     Friend msSwitchDisableProtection, msSwitchTraining, msSwitchOff, msSwitchRunSmart, msSwitchOn,
         msSwitchAutoActivate As System.Windows.Forms.ToolStripMenuItem
-    Friend bgHide1, bgShow1, bgShow3 As System.Windows.Forms.ToolStripSeparator
 
     ' Controls of the 2.0 start-up (Main.Shown)
     Friend VS_StatusLB, VS_LicensedTo, TrialDaysLB As System.Windows.Forms.Label
@@ -26,28 +20,28 @@ Partial Public Class Main
         Me.components = New System.ComponentModel.Container()
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.TrayContextMenu = New System.Windows.Forms.ContextMenuStrip(Me.components)
-        Me.pi = New System.Windows.Forms.ToolStripMenuItem()
-        Me.pj = New System.Windows.Forms.ToolStripMenuItem()
-        Me.pk = New System.Windows.Forms.ToolStripSeparator()
-        Me.pl = New System.Windows.Forms.ToolStripMenuItem()
-        Me.pm = New System.Windows.Forms.ToolStripMenuItem()
-        Me.pn = New System.Windows.Forms.ToolStripMenuItem()
-        Me.po = New System.Windows.Forms.ToolStripSeparator()
-        Me.pp = New System.Windows.Forms.ToolStripMenuItem()
-        Me.pq = New System.Windows.Forms.ToolStripMenuItem()
-        Me.pr = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ps = New System.Windows.Forms.ToolStripMenuItem()
-        Me.pt = New System.Windows.Forms.ToolStripMenuItem()
-        Me.pu = New System.Windows.Forms.ToolStripMenuItem()
-        Me.pv = New System.Windows.Forms.ToolStripSeparator()
-        Me.pz = New System.Windows.Forms.Label()
-        Me.qc = New System.Windows.Forms.PictureBox()
-        Me.qd = New System.Windows.Forms.Timer(Me.components)
-        Me.qe = New System.ComponentModel.BackgroundWorker()
-        Me.qf = New System.ComponentModel.BackgroundWorker()
-        Me.qh = New System.Windows.Forms.PictureBox()
-        Me.qi = New System.Windows.Forms.Timer(Me.components)
-        Me.qj = New System.Windows.Forms.NotifyIcon(Me.components)
+        Me.msVSStatus = New System.Windows.Forms.ToolStripMenuItem()
+        Me.msOptions = New System.Windows.Forms.ToolStripMenuItem()
+        Me.bgHide1 = New System.Windows.Forms.ToolStripSeparator()
+        Me.AlwaysOnToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.IgnorePossibleMaliciousProcessesToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.AutomaticDetectionToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.bgShow1 = New System.Windows.Forms.ToolStripSeparator()
+        Me.TrainingModeOnToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.DisableToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.AutoReactivateToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.bgShow2 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.HowItWorksToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.CheckForUpdateToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.bgShow3 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ZeroPoint_Panel = New System.Windows.Forms.Label()
+        Me.Mode_PictureBox = New System.Windows.Forms.PictureBox()
+        Me.BlinkTimer = New System.Windows.Forms.Timer(Me.components)
+        Me.BackgroundWorkerAfterVSLoads = New System.ComponentModel.BackgroundWorker()
+        Me.BackgroundWorkerSyncSnapshot = New System.ComponentModel.BackgroundWorker()
+        Me.ProtectionMode_Panel = New System.Windows.Forms.PictureBox()
+        Me.LockDownTimer = New System.Windows.Forms.Timer(Me.components)
+        Me.TrayIcon = New System.Windows.Forms.NotifyIcon(Me.components)
         Me.VS_StatusLB = New System.Windows.Forms.Label()
         Me.VS_LicensedTo = New System.Windows.Forms.Label()
         Me.TrialDaysLB = New System.Windows.Forms.Label()
@@ -61,95 +55,73 @@ Partial Public Class Main
         Me.SLDPN = New System.Windows.Forms.Panel()
         Me.UpgradeBTN = New System.Windows.Forms.Button()
         Me.TrayContextMenu.SuspendLayout()
-        CType(Me.qc, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.qh, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.Mode_PictureBox, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ProtectionMode_Panel, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
         'TrayContextMenu
         '
-        Me.TrayContextMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.pi, Me.pj, Me.pk, Me.pl, Me.pm, Me.pn, Me.po, Me.pp, Me.pq, Me.pr, Me.ps, Me.pt, Me.pu, Me.pv})
+        Me.TrayContextMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.msVSStatus, Me.msOptions, Me.bgHide1, Me.AlwaysOnToolStripMenuItem, Me.IgnorePossibleMaliciousProcessesToolStripMenuItem, Me.AutomaticDetectionToolStripMenuItem, Me.bgShow1, Me.TrainingModeOnToolStripMenuItem, Me.DisableToolStripMenuItem, Me.AutoReactivateToolStripMenuItem, Me.bgShow2, Me.HowItWorksToolStripMenuItem, Me.CheckForUpdateToolStripMenuItem, Me.bgShow3})
         AddHandler Me.TrayContextMenu.Opening, AddressOf FormClosing1
-        AddHandler Me.TrayContextMenu.Closed, Sub() gb = False
-        Me.pi.Text = ""
-        Me.msVSStatus = Me.pi
-        Me.pj.Text = "Options"
-        Me.msOptions = Me.pj
-        Me.bgHide1 = Me.pk
-        Me.pl.Text = "Always On"
-        Me.AlwaysOnToolStripMenuItem = Me.pl
-        Me.msSwitchOn = Me.pl
-        Me.pm.Text = "Ignore Possible Malicious Processes"
-        Me.IgnorePossibleMaliciousProcessesToolStripMenuItem = Me.pm
-        Me.msSwitchOff = Me.pm
-        Me.pn.Text = "Automatic Detection"
-        Me.AutomaticDetectionToolStripMenuItem = Me.pn
-        Me.msSwitchRunSmart = Me.pn
-        Me.bgShow1 = Me.po
-        Me.pp.Text = "Training Mode On"
-        Me.TrainingModeOnToolStripMenuItem = Me.pp
-        Me.msSwitchTraining = Me.pp
-        Me.pq.Text = "Disable"
-        Me.DisableToolStripMenuItem = Me.pq
-        Me.msSwitchDisableProtection = Me.pq
-        Me.pr.Text = "Auto Reactivate"
-        Me.AutoReactivateToolStripMenuItem = Me.pr
-        Me.msSwitchAutoActivate = Me.pr
-        Me.ps.Text = "Auto Position"
-        Me.bgShow2 = Me.ps
-        Me.pt.Text = "How It Works"
-        Me.pu.Text = "Check For Update"
-        Me.bgShow3 = Me.pv
+        AddHandler Me.TrayContextMenu.Closed, Sub() PopupIsOpen = False
+        Me.msVSStatus.Text = ""
+        Me.msOptions.Text = "Options"
+        Me.AlwaysOnToolStripMenuItem.Text = "Always On"
+        Me.msSwitchOn = Me.AlwaysOnToolStripMenuItem
+        Me.IgnorePossibleMaliciousProcessesToolStripMenuItem.Text = "Ignore Possible Malicious Processes"
+        Me.msSwitchOff = Me.IgnorePossibleMaliciousProcessesToolStripMenuItem
+        Me.AutomaticDetectionToolStripMenuItem.Text = "Automatic Detection"
+        Me.msSwitchRunSmart = Me.AutomaticDetectionToolStripMenuItem
+        Me.TrainingModeOnToolStripMenuItem.Text = "Training Mode On"
+        Me.msSwitchTraining = Me.TrainingModeOnToolStripMenuItem
+        Me.DisableToolStripMenuItem.Text = "Disable"
+        Me.msSwitchDisableProtection = Me.DisableToolStripMenuItem
+        Me.AutoReactivateToolStripMenuItem.Text = "Auto Reactivate"
+        Me.msSwitchAutoActivate = Me.AutoReactivateToolStripMenuItem
+        Me.bgShow2.Text = "Auto Position"
+        Me.HowItWorksToolStripMenuItem.Text = "How It Works"
+        Me.CheckForUpdateToolStripMenuItem.Text = "Check For Update"
         '
-        'qc: the mode picture
+        'Mode_PictureBox
         '
-        Me.qc.Location = New System.Drawing.Point(0, 0)
-        Me.qc.Size = New System.Drawing.Size(100, 92)
-        Me.qc.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
-        Me.qc.TabStop = False
-        AddHandler Me.qc.Click, AddressOf Autoactivate
-        Me.Mode_PictureBox = Me.qc
-        Me.bgBrasaVik3 = Me.qc
+        Me.Mode_PictureBox.Location = New System.Drawing.Point(0, 0)
+        Me.Mode_PictureBox.Size = New System.Drawing.Size(100, 92)
+        Me.Mode_PictureBox.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+        Me.Mode_PictureBox.TabStop = False
+        AddHandler Me.Mode_PictureBox.Click, AddressOf Autoactivate
+        Me.bgBrasaVik3 = Me.Mode_PictureBox
         '
-        'qh: the progress picture
+        'ProtectionMode_Panel: the progress picture
         '
-        Me.qh.Location = New System.Drawing.Point(0, 0)
-        Me.qh.Size = New System.Drawing.Size(100, 92)
-        Me.qh.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
-        Me.qh.TabStop = False
-        Me.qh.Visible = False
-        Me.ProtectionMode_Panel = Me.qh
+        Me.ProtectionMode_Panel.Location = New System.Drawing.Point(0, 0)
+        Me.ProtectionMode_Panel.Size = New System.Drawing.Size(100, 92)
+        Me.ProtectionMode_Panel.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+        Me.ProtectionMode_Panel.TabStop = False
+        Me.ProtectionMode_Panel.Visible = False
         '
-        'pz: the zero point (status) bar
+        'ZeroPoint_Panel: the status bar
         '
-        Me.pz.Location = New System.Drawing.Point(0, 92)
-        Me.pz.Size = New System.Drawing.Size(100, 8)
-        Me.ZeroPoint_Panel = Me.pz
-        Me.StatusPanel = Me.pz
+        Me.ZeroPoint_Panel.Location = New System.Drawing.Point(0, 92)
+        Me.ZeroPoint_Panel.Size = New System.Drawing.Size(100, 8)
+        Me.StatusPanel = Me.ZeroPoint_Panel
         '
         'Timers and background workers
         '
-        Me.qd.Interval = 500
-        Me.BlinkTimer = Me.qd
-        Me.qi.Interval = 1000
-        Me.LockDownTimer = Me.qi
-        Me.qe.WorkerSupportsCancellation = True
-        Me.BackgroundWorkerAfterVSLoads = Me.qe
+        Me.BlinkTimer.Interval = 500
+        Me.LockDownTimer.Interval = 1000
+        Me.BackgroundWorkerAfterVSLoads.WorkerSupportsCancellation = True
         AddHandler Me.BackgroundWorkerAfterVSLoads.DoWork, AddressOf VS_BGW_DoWork
-        Me.qf.WorkerSupportsCancellation = True
-        Me.BackgroundWorkerSyncSnapshot = Me.qf
+        Me.BackgroundWorkerSyncSnapshot.WorkerSupportsCancellation = True
         Me.ModeToolTip = Me.ToolTip1
-        Me.ThreadBackground = Me.qn
         MainModule.Default.RunningMain = Me
-        Me.Utils = Me.qp
         '
-        'qj: the tray icon
+        'TrayIcon
         '
-        Me.qj.ContextMenuStrip = Me.TrayContextMenu
-        Me.qj.Icon = Global.BrasaVik.My.Resources.Resources.ZeroPointIdle
-        Me.qj.Text = Global.BrasaVik.My.Resources.Resources.FormText
-        Me.qj.Visible = True
-        Me.TrayIcon = Me.qj
-        Me.TrayNotifyIcon = Me.qj
+        Me.TrayIcon.ContextMenuStrip = Me.TrayContextMenu
+        Me.TrayIcon.Icon = Global.BrasaVik.My.Resources.Resources.ZeroPointIdle
+        Me.TrayIcon.Text = Global.BrasaVik.My.Resources.Resources.FormText
+        Me.TrayIcon.Visible = True
+        Me.TrayNotifyIcon = Me.TrayIcon
         '
         'Controls of the 2.0 start-up
         '
@@ -161,17 +133,17 @@ Partial Public Class Main
         'Main
         '
         Me.ClientSize = New System.Drawing.Size(100, 100)
-        Me.Controls.Add(Me.qh)
-        Me.Controls.Add(Me.qc)
-        Me.Controls.Add(Me.pz)
+        Me.Controls.Add(Me.ProtectionMode_Panel)
+        Me.Controls.Add(Me.Mode_PictureBox)
+        Me.Controls.Add(Me.ZeroPoint_Panel)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = Global.BrasaVik.My.Resources.Resources.FormText
         Me.TopMost = True
         Me.TrayContextMenu.ResumeLayout(False)
-        CType(Me.qc, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.qh, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.Mode_PictureBox, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ProtectionMode_Panel, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
 
     End Sub

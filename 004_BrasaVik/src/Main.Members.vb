@@ -4,40 +4,20 @@ Partial Public Class Main
     Inherits System.Windows.Forms.Form
 
     ' State of the tray menu, the shield and the timers (Main.Tray)
-    Friend eh, eo, fr, fy, ey, ex, fc, fe As Boolean
-    Friend dx, dw, dm, eu, ff As Integer
-    Friend fb As Integer = 60
-    Friend fd As Long
+    Friend eh, eo, fr, fy, ey, ex, trainingOnIdleEnabled, notifyOffEnabled As Boolean
+    Friend shieldTop, shieldLeft, dm, blinkCount, notifyOffMinutes As Integer
+    Friend reactivateSeconds As Integer = 60
+    Friend idleSecondsBeforeTraining As Long
 
     ' The password that locks the settings (the settings window sets it)
-    Private ReadOnly Property dq As String
+    Private ReadOnly Property settingsPassword As String
         Get
             Return SharedLogic.AdministrationLockSettingsPassword
         End Get
     End Property
 
     Private ee As New List(Of String)
-    Friend ix, iy As New List(Of String)
-
-    ' A popup (settings, user prompt) is open
-    Private Property gb As Boolean
-        Get
-            Return PopupIsOpen
-        End Get
-        Set(value As Boolean)
-            PopupIsOpen = value
-        End Set
-    End Property
-
-    ' The auto reactivate option
-    Private Property fa As Boolean
-        Get
-            Return auto_enable_vs
-        End Get
-        Set(value As Boolean)
-            auto_enable_vs = value
-        End Set
-    End Property
+    Friend startupProcessIds, rundll32ProcessIds As New List(Of String)
 
     ''' <summary>
     ''' Files of the user log, snapshot, command-line and quarantine storages, in the program's folder
@@ -58,18 +38,11 @@ Partial Public Class Main
         End Function
     End Class
 
-    ' The registered programs are added to the snapshot
-    Private NotInheritable Class j
-        Friend Shared Sub ce(item As ProcessItem)
-            Settings.AddToSnapshot(item)
-        End Sub
-    End Class
-
     Private Sub LoadGlobalSettings()
-        AppNotifyFileData = qr
-        ShieldSnapShot = qt
-        ShieldCommandLineLogFile = qu
-        ShieldQuarantineData = qv
+        AppNotifyFileData = userlogPath
+        ShieldSnapShot = snapshotStoragePath
+        ShieldCommandLineLogFile = commandlineStoragePath
+        ShieldQuarantineData = quarantineStoragePath
 
         Globals.StartTime = VSSettings.DateTimeItem("StartTime")
         Globals.FirstRun = (Globals.StartTime = DateTime.MinValue)
@@ -90,8 +63,8 @@ Partial Public Class Main
         refreshTimer.SynchronizingObject = Me
         refreshTimer.Start()
         reactivateTimer.SynchronizingObject = Me
-        rn.SynchronizingObject = Me
-        AddHandler rn.Elapsed, AddressOf NotifyOffTimer_Elapsed
+        notifyOffTimer.SynchronizingObject = Me
+        AddHandler notifyOffTimer.Elapsed, AddressOf NotifyOffTimer_Elapsed
     End Sub
 
     Public Sub InitTimer()
@@ -120,7 +93,7 @@ Partial Public Class Main
     ''' Asks for the settings password; the settings open once it is accepted.
     ''' </summary>
     Public Sub OpenPassword(message As String)
-        Using p1 As New Password(message, dq)
+        Using p1 As New Password(message, settingsPassword)
             p1.ShowDialog()
         End Using
         If GlobalVars.PasswordAccepted Then
@@ -150,7 +123,7 @@ Partial Public Class Main
     End Sub
 
     Private Sub AutoReactivateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AutoReactivateToolStripMenuItem.Click
-        fa = Not fa
+        auto_enable_vs = Not auto_enable_vs
         HandleAutoReactivateOption()
         UpdateMenuItem(GetMode())
     End Sub
@@ -163,11 +136,11 @@ Partial Public Class Main
         AutoPositionShield()
     End Sub
 
-    Private Sub HowItWorks_Click(sender As Object, e As EventArgs) Handles pt.Click
+    Private Sub HowItWorks_Click(sender As Object, e As EventArgs) Handles HowItWorksToolStripMenuItem.Click
         ShowHowItWorks()
     End Sub
 
-    Private Sub UpdateCheck_Click(sender As Object, e As EventArgs) Handles pu.Click
+    Private Sub UpdateCheck_Click(sender As Object, e As EventArgs) Handles CheckForUpdateToolStripMenuItem.Click
         UpdateCheck()
     End Sub
 End Class

@@ -3,16 +3,6 @@ Imports System.ComponentModel
 Partial Public Class Main
     Inherits Form
 
-#Region "VARIABLES"
-    ' BGW THREAD
-    Dim ThreadBackground As Threading.Thread
-
-
-    Dim Utils As Utilities
-
-#End Region
-
-
     ''' <summary>
     ''' BRASAVIK 2.0 INIT
     ''' </summary>
@@ -33,13 +23,11 @@ Partial Public Class Main
 
             End If
 
-
             ' Set date time item
             If Globals.StartTime = DateTime.MinValue Then
                 Globals.StartTime = DateTime.Now
                 VSSettings.DateTimeItem("StartTime") = Globals.StartTime
             End If
-
 
             ' First run
             If Globals.FirstRun Then
@@ -67,7 +55,6 @@ Partial Public Class Main
                 RefreshSnapShot()
 
             End If
-
 
             ' Licence check
             Try
@@ -257,7 +244,6 @@ Partial Public Class Main
 
         End If
 
-
         ' CHECKING SPECIFIED TRIAL DAYS
         If (nowTime > Globals.StartTime.AddDays(21) And Globals.FirstRunQuery) Then
 
@@ -276,7 +262,6 @@ Partial Public Class Main
             VSSettings.BooleanItem("FirstRunQuery") = False
 
         End If
-
 
         ' Perform Updates
         If (Not Globals.FirstRun) And (Globals.AutoUpdate) Then

@@ -216,7 +216,7 @@ Partial Public Class Main
     Protected Overrides Sub WndProc(ByRef m As Message)
 
         Try
-            If (m.Msg = rp) Then
+            If (m.Msg = WM_DEVICECHANGE) Then
                 Dim wParam As IntPtr = m.WParam
                 Select Case wParam
                     Case New IntPtr(WM_DEVICECHANGE_WPPARAMS.DBT_DEVICEARRIVAL)

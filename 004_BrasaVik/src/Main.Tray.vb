@@ -1,22 +1,22 @@
 Partial Public Class Main
     Inherits Form
 
-    Private qo As HowItWorks
+    Private howItWorksForm As HowItWorks
 
 
-    Private qz As Image
-    Private ra As Icon
-    Private rb As Color
-    Private re As Boolean
-    Private rf As Integer
+    Private savedModeImage As Image
+    Private savedTrayIcon As Icon
+    Private savedStatusColor As Color
+    Private showAlertImage As Boolean
+    Private blinksLeft As Integer
     'AutoActivate Trackers
-    Private rg As VSMode
-    Private rh As Boolean
-    Private rm As VSMode
+    Private modeBeforeTraining As VSMode
+    Private trainingOnIdle As Boolean
+    Private modeBeforeReactivate As VSMode
     'NotifyOFF Tracker
 
     Private Sub FormClosing1(m As Object, o As System.ComponentModel.CancelEventArgs) Handles Me.FormClosing
-        gb = True
+        PopupIsOpen = True
 
         If eh Then
             bgHide1.Visible = False
@@ -65,9 +65,9 @@ Partial Public Class Main
     End Sub
 
     Private Sub ShowHowItWorks()
-        qo = New HowItWorks
-        qo._Main = Me
-        qo.Show()
+        howItWorksForm = New HowItWorks
+        howItWorksForm._Main = Me
+        howItWorksForm.Show()
     End Sub
 
     Public Sub OpenMiniPrompt(miniPromptMessage As String, processItem As ProcessItem, VirusTotalEngineCount As Integer, showVirusTotalPanel As Boolean)
@@ -81,8 +81,8 @@ Partial Public Class Main
     End Sub
 
     Public Sub OpenSettings()
-        gb = True
-        If dq = "" Then
+        PopupIsOpen = True
+        If settingsPassword = "" Then
             Using p1 As New Settings
                 p1._Main = Me
                 p1.ShowDialog()
@@ -91,11 +91,11 @@ Partial Public Class Main
             OpenPassword(gs.nq)
         End If
 
-        gb = False
+        PopupIsOpen = False
     End Sub
 
     Public Sub OpenUserPrompt(newProcess As ProcessItem, ByRef allows As Boolean, dropped As Boolean)
-        gb = True
+        PopupIsOpen = True
         If fr Then
             ShowProgressBar()
         End If
@@ -109,7 +109,7 @@ Partial Public Class Main
             allows = wProceedForm.allows
         End Using
         StopBlinkTimer()
-        gb = False
+        PopupIsOpen = False
     End Sub
 
     Public Sub AutoPositionShield()
@@ -123,9 +123,9 @@ Partial Public Class Main
         screenHeight = w.Height - Me.Height
         screenWidth = w.Width - Me.Width - 18
 
-        dx = screenHeight
-        dw = screenWidth
-        Me.Location = New Point(dw, dx)
+        shieldTop = screenHeight
+        shieldLeft = screenWidth
+        Me.Location = New Point(shieldLeft, shieldTop)
     End Sub
 
     Public Sub ManualPostionShield()
@@ -135,11 +135,11 @@ Partial Public Class Main
 
         screenHeight = w.Height - Me.Height
         screenWidth = w.Width - Me.Width
-        If dx < 0 Or dx > screenHeight Or dw < 0 Or dw > screenWidth Then
-            dx = screenHeight
-            dw = screenWidth
+        If shieldTop < 0 Or shieldTop > screenHeight Or shieldLeft < 0 Or shieldLeft > screenWidth Then
+            shieldTop = screenHeight
+            shieldLeft = screenWidth
         End If
-        Me.Location = New Point(dw, dx)
+        Me.Location = New Point(shieldLeft, shieldTop)
     End Sub
 
     Private Sub AddRegisteredProgramToProcessList()
@@ -154,28 +154,28 @@ Partial Public Class Main
                 Dim dll As String = pathParts(pathParts.Length - 1)
                 Dim pid As Integer = 0
                 Dim w1 As New ProcessItem(pid, dll.ToLower, oValue.ToString.ToLower, fileSHA256, Nothing)
-                j.ce(w1)
+                Settings.AddToSnapshot(w1)
             End If
         End If
     End Sub
 
     <System.Security.Permissions.EnvironmentPermissionAttribute(System.Security.Permissions.SecurityAction.Demand, Unrestricted:=True)>
     Public Sub InitializePIDTracker()
-        ix.Clear()
+        startupProcessIds.Clear()
         Dim processes() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcesses
         For n1 As Integer = 0 To processes.Length - 1
             Dim w1 As System.Diagnostics.Process = processes(n1)
-            ix.Add(CStr(w1.Id))
+            startupProcessIds.Add(CStr(w1.Id))
         Next
     End Sub
 
     <System.Security.Permissions.EnvironmentPermissionAttribute(System.Security.Permissions.SecurityAction.Demand, Unrestricted:=True)>
     Public Sub InitializeRundll32Tracker()
-        iy.Clear()
+        rundll32ProcessIds.Clear()
         Dim processes() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName(gs.vd)
         For n1 As Integer = 0 To processes.Length - 1
             Dim w1 As System.Diagnostics.Process = processes(n1)
-            iy.Add(CStr(w1.Id))
+            rundll32ProcessIds.Add(CStr(w1.Id))
         Next
     End Sub
 
@@ -189,7 +189,7 @@ Partial Public Class Main
                 Dim check1 As String = reader1.ReadToEnd
                 reader1.Close()
                 response1.Close()
-                If check1.Length <= 5 And check1.Contains(qw) = False Then
+                If check1.Length <= 5 And check1.Contains(currentVersion) = False Then
                     If MessageBox.Show(gs.va, gs.vb, System.Windows.Forms.MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
                         Process.Start(gs.vc)
                         TrayNotifyIcon.Dispose()
@@ -212,11 +212,11 @@ Partial Public Class Main
 
     Private Sub StartBlinkTimer()
         If BrasaVikIsFlashing = False Then
-            qz = bgBrasaVik3.Image
-            ra = TrayNotifyIcon.Icon
-            rb = StatusPanel.BackColor
-            BlinkTimer.Tag = eu
-            re = True
+            savedModeImage = bgBrasaVik3.Image
+            savedTrayIcon = TrayNotifyIcon.Icon
+            savedStatusColor = StatusPanel.BackColor
+            BlinkTimer.Tag = blinkCount
+            showAlertImage = True
             BrasaVikIsFlashing = True
             BlinkTimer.Enabled = True
         End If
@@ -232,41 +232,41 @@ Partial Public Class Main
     End Sub
 
     Private Sub BlinkTimer_Tick(sender As Object, e As EventArgs)
-        rf = CInt(BlinkTimer.Tag)
-        If re Then
+        blinksLeft = CInt(BlinkTimer.Tag)
+        If showAlertImage Then
             bgBrasaVik3.Image = am.ts
             TrayNotifyIcon.Icon = am.tt
             StatusPanel.BackColor = System.Drawing.ColorTranslator.FromHtml(gs.nn)
         Else
-            bgBrasaVik3.Image = qz
-            TrayNotifyIcon.Icon = ra
-            StatusPanel.BackColor = rb
-            rf -= 1
-            BlinkTimer.Tag = rf
-            If rf = 0 Then
+            bgBrasaVik3.Image = savedModeImage
+            TrayNotifyIcon.Icon = savedTrayIcon
+            StatusPanel.BackColor = savedStatusColor
+            blinksLeft -= 1
+            BlinkTimer.Tag = blinksLeft
+            If blinksLeft = 0 Then
                 StopBlinkTimer()
             End If
         End If
-        re = Not re
+        showAlertImage = Not showAlertImage
     End Sub
 
     Private Sub AutoActivateTimer_Tick(sender As Object, e As EventArgs)
-        If fc = False Then
+        If trainingOnIdleEnabled = False Then
             Return
         End If
         Dim modeState As VSMode
 
-        If rh Then
-            If Utilities.GetIdleSeconds < fd Then
-                rh = False
-                SetMode(rg)
+        If trainingOnIdle Then
+            If Utilities.GetIdleSeconds < idleSecondsBeforeTraining Then
+                trainingOnIdle = False
+                SetMode(modeBeforeTraining)
             End If
         Else
             modeState = GetMode()
             If modeState = VSMode.AlwaysON Or modeState = VSMode.AlwaysOFF Or modeState = VSMode.SmartOFF Or modeState = VSMode.SmartON Then
-                If Utilities.GetIdleSeconds > fd Then
-                    rg = modeState
-                    rh = True
+                If Utilities.GetIdleSeconds > idleSecondsBeforeTraining Then
+                    modeBeforeTraining = modeState
+                    trainingOnIdle = True
                     SetMode(VSMode.Training)
                 End If
             End If
@@ -277,12 +277,12 @@ Partial Public Class Main
     Public Sub HandleAutoReactivateOption()
         'AutoReactivate Option Handling
         If reactivateTimer.Enabled = True Then : reactivateTimer.Enabled = False : End If
-        If fa Then
+        If auto_enable_vs Then
             Dim state As VSMode
             state = GetMode()
             If state = VSMode.AlwaysOFF Or state = VSMode.SmartOFF Then
-                rm = state 'Store current mode state before timer restores protection
-                reactivateTimer.Interval = fb * 1000 '1000ms/sec
+                modeBeforeReactivate = state 'Store current mode state before timer restores protection
+                reactivateTimer.Interval = reactivateSeconds * 1000 '1000ms/sec
                 reactivateTimer.Enabled = True
                 ey = False
             End If
@@ -293,9 +293,9 @@ Partial Public Class Main
     Public Sub ReactivateTimerElapsed()
         ee.Clear()
         ex = False 'Always set False first b4 calling SetMode()
-        If rm = VSMode.AlwaysOFF Then
+        If modeBeforeReactivate = VSMode.AlwaysOFF Then
             SetMode(VSMode.AlwaysON)
-        ElseIf rm = VSMode.SmartOFF Then
+        ElseIf modeBeforeReactivate = VSMode.SmartOFF Then
             Dim processes() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcesses
             If Utilities.BrowserProcessIsRunning(processes) Then
                 SetMode(VSMode.SmartON)
@@ -305,22 +305,22 @@ Partial Public Class Main
 
     Public Sub HandleNotifyOFFOption()
         'The method where notify off is handled
-        If rn.Enabled = True Then : rn.Enabled = False : End If
-        If fe And Not rh Then
+        If notifyOffTimer.Enabled = True Then : notifyOffTimer.Enabled = False : End If
+        If notifyOffEnabled And Not trainingOnIdle Then
             Dim state As VSMode
             state = GetMode()
             If state = VSMode.DisableProtection Or state = VSMode.Training Then
-                rn.Interval = ff * 60 * 1000
-                rn.Enabled = True
+                notifyOffTimer.Interval = notifyOffMinutes * 60 * 1000
+                notifyOffTimer.Enabled = True
             Else
-                rn.Enabled = False
+                notifyOffTimer.Enabled = False
             End If
         End If
     End Sub
 
     Private Sub NotifyOffTimer_Elapsed(ByVal m As Object, ByVal o As System.Timers.ElapsedEventArgs)
-        If fe Then
-            rn.Enabled = False
+        If notifyOffEnabled Then
+            notifyOffTimer.Enabled = False
             TopMost = True
             If MessageBox.Show(gs.xe, gs.when_pc_is_unsecure, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
                 If dm = 4 Or dm = 5 Then
@@ -329,7 +329,7 @@ Partial Public Class Main
                     SetMode(VSMode.SmartON)
                 End If
             Else
-                rn.Enabled = True
+                notifyOffTimer.Enabled = True
             End If
         End If
     End Sub

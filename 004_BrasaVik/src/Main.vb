@@ -3,7 +3,6 @@
 Imports System.Data.SQLite
 Imports System.Threading
 
-
 Imports System.Resources
 Imports System.Xml.XPath
 Imports System.Xml.Serialization
@@ -65,15 +64,6 @@ Partial Public Class Main
 
   Dim util As BrasaVik.Utilities
   Dim rx As BrasaVik.RegistryUtils
-
-  Dim userlogPath As String
-  Dim userlogStorage As BrasaVik.UserLogStorage
-
-  Dim snapshotStoragePath As String
-
-  Dim commandlineStoragePath As String
-
-  Dim quarantineStoragePath As String
 
   Dim settingsPath As String
 

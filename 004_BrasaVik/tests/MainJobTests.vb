@@ -155,7 +155,7 @@ Public Class MainJobTests
     Public Sub HowItWorksOpensAndItsButtonsTurnThePages()
         GlobalVariables.ShowSlideShowOnTheStartUp = True
         VSSettings.BooleanItem("ShowSlideShowOnTheStartUp") = True
-        form.pt.PerformClick()
+        form.HowItWorksToolStripMenuItem.PerformClick()
         Dim window = Application.OpenForms.OfType(Of HowItWorks)().Single()
         Try
             Assert.Same(form, window._Main)
@@ -198,10 +198,10 @@ Public Class MainJobTests
 
     <Fact>
     Public Sub UpdateCheckOfflineTellsTheUserOnlyWhenUpdateNotesAreOn()
-        Assert.Empty(Dialogs.Answering("OK", Sub() form.pu.PerformClick()))
+        Assert.Empty(Dialogs.Answering("OK", Sub() form.CheckForUpdateToolStripMenuItem.PerformClick()))
         form.ignoreUpdateNotify = False
         Try
-            Assert.Single(Dialogs.Answering("OK", Sub() form.pu.PerformClick()))
+            Assert.Single(Dialogs.Answering("OK", Sub() form.CheckForUpdateToolStripMenuItem.PerformClick()))
         Finally
             form.ignoreUpdateNotify = True
         End Try
@@ -215,11 +215,11 @@ Public Class MainJobTests
         Assert.Equal(New Drawing.Point(area.Width - form.Width - 18, area.Height - form.Height), form.Location)
         Assert.False(form.bgShow2.Checked)
 
-        form.dx = 5
-        form.dw = 7
+        form.shieldTop = 5
+        form.shieldLeft = 7
         form.ManualPostionShield()
         Assert.Equal(New Drawing.Point(7, 5), form.Location)
-        form.dx = -1
+        form.shieldTop = -1
         form.ManualPostionShield()
         Assert.Equal(New Drawing.Point(area.Width - form.Width, area.Height - form.Height), form.Location)
     End Sub
@@ -247,20 +247,20 @@ Public Class MainJobTests
     <Fact>
     Public Sub TrainingOnIdleStartsAfterTheIdleTimeAndEndsOnInput()
         form.SetMode(VSMode.AlwaysON)
-        form.fd = -1   ' any idle time is over the limit
+        form.idleSecondsBeforeTraining = -1   ' any idle time is over the limit
         Run(form, "AutoActivateTimer_Tick", Nothing, EventArgs.Empty)
         Assert.Equal(VSMode.AlwaysON, form.GetMode())   ' the option is off
 
-        form.fc = True
+        form.trainingOnIdleEnabled = True
         Try
             Run(form, "AutoActivateTimer_Tick", Nothing, EventArgs.Empty)
             Assert.Equal(VSMode.Training, form.GetMode())
-            form.fd = 1000   ' the user is back (the stand-in reports input just now)
+            form.idleSecondsBeforeTraining = 1000   ' the user is back (the stand-in reports input just now)
             Run(form, "AutoActivateTimer_Tick", Nothing, EventArgs.Empty)
             Assert.Equal(VSMode.AlwaysON, form.GetMode())
         Finally
-            form.fc = False
-            form.fd = 0
+            form.trainingOnIdleEnabled = False
+            form.idleSecondsBeforeTraining = 0
         End Try
     End Sub
 
@@ -287,9 +287,9 @@ Public Class MainJobTests
 
     <Fact>
     Public Sub ProtectionOffReminderAsksAndTurnsProtectionBackOn()
-        Dim reminder = Field(Of Timers.Timer)(form, "rn")
-        form.fe = True
-        form.ff = 1
+        Dim reminder = Field(Of Timers.Timer)(form, "notifyOffTimer")
+        form.notifyOffEnabled = True
+        form.notifyOffMinutes = 1
         Try
             form.SetMode(VSMode.DisableProtection)
             Assert.True(reminder.Enabled)
@@ -301,8 +301,8 @@ Public Class MainJobTests
             Assert.Equal(VSMode.SmartON, form.GetMode())
             Assert.False(reminder.Enabled)
         Finally
-            form.fe = False
-            form.ff = 0
+            form.notifyOffEnabled = False
+            form.notifyOffMinutes = 0
             reminder.Enabled = False
         End Try
     End Sub
@@ -403,10 +403,10 @@ Public Class MainJobTests
     <Fact>
     Public Sub TrackersListTheRunningProcessesAndTheRundll32Ones()
         form.InitializePIDTracker()
-        Assert.Contains(CStr(Process.GetCurrentProcess().Id), form.ix)
+        Assert.Contains(CStr(Process.GetCurrentProcess().Id), form.startupProcessIds)
         Using rundll = StartNamed("vd")   ' the tracked name is hidden: its holder's identifier serves
             form.InitializeRundll32Tracker()
-            Assert.Equal({CStr(rundll.Id)}, form.iy)
+            Assert.Equal({CStr(rundll.Id)}, form.rundll32ProcessIds)
             rundll.Kill()
         End Using
     End Sub
