@@ -211,8 +211,8 @@ Public Class CommandLineHandler
                     If newProcessCommandLine.Contains(Chr(34)) = False And newProcessCommandLine.Contains(Chr(39)) = False Then
 
                         For Each c In New_Command_Line_Safe_List
-                            Dim x As Integer = Utilities.Levenshtein_distance(newProcessCommandLine, c)
-                            If x < 35 Then
+                            Dim distance As Integer = Utilities.Levenshtein_distance(newProcessCommandLine, c)
+                            If distance < 35 Then
                                 allows = True
                                 Exit For
 

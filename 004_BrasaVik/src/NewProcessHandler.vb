@@ -13,7 +13,7 @@ Public Class NewProcessHandler
     Dim blockReply As String = ""
     Dim inBuffer(2048) As Byte
     Dim outBuffer() As Byte
-    Private ptd() As ThreadDetails
+    Private threadList() As ThreadDetails
     Private maxThreads As Integer
     Private passwordOk As Boolean = False
     Private _disposed As Boolean
@@ -22,11 +22,11 @@ Public Class NewProcessHandler
         System.Console.WriteLine("")
         mainForm = My.Forms.Main
         maxThreads = threadCount - 1
-        ReDim ptd(maxThreads)
+        ReDim threadList(maxThreads)
         Dim i As Integer = 0
 nextt:
         If i <= maxThreads Then
-            ptd(i) = New ThreadDetails
+            threadList(i) = New ThreadDetails
             i = i + 1
             GoTo nextt
         End If
@@ -48,8 +48,8 @@ nextt:
             gotNewThread = Nothing
 
             For t3 = 0 To maxThreads
-                If Not ptd(t3).Used Then
-                    gotNewThread = ptd(t3)
+                If Not threadList(t3).Used Then
+                    gotNewThread = threadList(t3)
                     Exit For
                 End If
             Next
@@ -64,8 +64,8 @@ nextt:
             allDone = New List(Of ManualResetEvent)
 
             For t = 0 To maxThreads
-                If ptd(t).Used Then
-                    allDone.Add(ptd(t).StartedEvent)
+                If threadList(t).Used Then
+                    allDone.Add(threadList(t).StartedEvent)
                 End If
             Next
 

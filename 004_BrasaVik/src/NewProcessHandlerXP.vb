@@ -107,38 +107,38 @@ Public Class NewProcessHandlerXP
                         ThreadDetails.StartedEvent.Set()
                         kernel32.ReadFile(pipeHandle, pipeBuffer, 2048, bytesWritten, CType(nativeOverlapped, Threading.NativeOverlapped))
 
-                        Dim tmp() As Char = New Char(CInt(bytesWritten / 2)) {}
-                        Buffer.BlockCopy(pipeBuffer, 0, tmp, 0, bytesWritten)
+                        Dim chars() As Char = New Char(CInt(bytesWritten / 2)) {}
+                        Buffer.BlockCopy(pipeBuffer, 0, chars, 0, bytesWritten)
 
-                        Dim data As String = New String(tmp)
+                        Dim data As String = New String(chars)
                         Dim commands As String() = data.Split(New Char() {ControlChars.Lf}, StringSplitOptions.None)
                         Dim processId As Integer = 0
-                        Dim fullpath As String = String.Empty
-                        Dim ac As String = String.Empty
-                        Dim processname As String = String.Empty
+                        Dim processName As String = String.Empty
+                        Dim processPath As String = String.Empty
+                        Dim commandLine As String = String.Empty
                         Dim fullcommand As String = String.Empty
 
                         If commands.Length > 0 Then
-                            ac = CheckInvalidPath(commands(0))
+                            processPath = CheckInvalidPath(commands(0))
                         End If
 
-                        If ac.StartsWith("Device") Then
-                            ac = ac.Replace("Device", "")
+                        If processPath.StartsWith("Device") Then
+                            processPath = processPath.Replace("Device", "")
                         End If
 
-                        If ac.StartsWith("\??\") Then
-                            ac = ac.Replace("\??\", "")
+                        If processPath.StartsWith("\??\") Then
+                            processPath = processPath.Replace("\??\", "")
                         End If
 
-                        fullpath = ac.Substring(ac.LastIndexOf("\") + 1)
+                        processName = processPath.Substring(processPath.LastIndexOf("\") + 1)
 
                         If processId = 0 Then
-                            Dim ops() As Process = Process.GetProcessesByName(Path.GetFileNameWithoutExtension(ac).ToLower)
-                            Dim z As Process
+                            Dim sameNameProcesses() As Process = Process.GetProcessesByName(Path.GetFileNameWithoutExtension(processPath).ToLower)
+                            Dim candidate As Process
 
-                            For Each z In ops
-                                If Not GlobalVars.UnkillableProcessCache.Contains(CStr(z.Id)) Then
-                                    processId = z.Id
+                            For Each candidate In sameNameProcesses
+                                If Not GlobalVars.UnkillableProcessCache.Contains(CStr(candidate.Id)) Then
+                                    processId = candidate.Id
                                 End If
                             Next
 
@@ -148,14 +148,14 @@ Public Class NewProcessHandlerXP
                                 GlobalVars.UnkillableProcessCache.Add(CStr(runningProcess.Id))
                             Next
                         End If
-                        processname = If(getcommandline(processId), String.Empty)
+                        commandLine = If(getcommandline(processId), String.Empty)
 
                         Dim mode As VSMode = MainForm.GetMode()
 
                         Dim IsExemption As Boolean = False
                         Dim isNewProcess As Boolean = True
 
-                        currentProcess = New ProcessItem(processId, fullpath, ac, MainForm.BrasaVikService.GetSHA256(ac), processname)
+                        currentProcess = New ProcessItem(processId, processName, processPath, MainForm.BrasaVikService.GetSHA256(processPath), commandLine)
                         GlobalVars.SelectedProcess = currentProcess
 
                         If currentProcess.ProcessPath.StartsWith("UNKNOWN") Then

@@ -1,7 +1,7 @@
 Imports System.Data.SQLite
 Imports System.Globalization
 Partial Public Class SnapShotStorage
-    Private ReadOnly uu As String
+    Private ReadOnly m_filePath As String
     Public Shared ReadOnly CreateTable As String
     Shared Sub New()
         CreateTable = String.Format(CultureInfo.InvariantCulture, "CREATE TABLE IF NOT EXISTS {0}(" &
@@ -48,13 +48,13 @@ Partial Public Class SnapShotStorage
 "vtanalysisresult")
     End Sub
     Sub New(ByVal filePath As String)
-        uu = filePath
+        m_filePath = filePath
     End Sub
 
     Public Function DoesProcessExists(item As ProcessItem) As Boolean
 
         Try
-            Using connection = Storage.GetConnection(uu)
+            Using connection = Storage.GetConnection(m_filePath)
                 Using command = New SQLiteCommand(connection)
 
                     command.CommandText = String.Format(
@@ -89,7 +89,7 @@ Partial Public Class SnapShotStorage
     Public Function AddProcess(item As ProcessItem) As Boolean
 
         Try
-            Using connection = Storage.GetConnection(uu)
+            Using connection = Storage.GetConnection(m_filePath)
                 Using command = New SQLiteCommand(connection)
                     command.CommandText = String.Format(
                         CultureInfo.InvariantCulture,
@@ -151,7 +151,7 @@ Partial Public Class SnapShotStorage
     Public Function GetScanResult(item As ProcessItem) As Integer
         Try
             Dim result As Integer = 0 'Unclassified
-            Using connection = Storage.GetConnection(uu)
+            Using connection = Storage.GetConnection(m_filePath)
                 Using command = New SQLiteCommand(connection)
                     command.CommandText = String.Format(
                         CultureInfo.InvariantCulture,
@@ -182,7 +182,7 @@ Partial Public Class SnapShotStorage
 
     Public Function UpdateScanResult(item As ProcessItem)
         Try
-            Using connection = Storage.GetConnection(uu)
+            Using connection = Storage.GetConnection(m_filePath)
                 Using command = New SQLiteCommand(connection)
                     command.CommandText = String.Format(
                         CultureInfo.InvariantCulture,
@@ -223,7 +223,7 @@ Partial Public Class SnapShotStorage
 
     Public Function SetScanResultsToMinusOne(item As ProcessItem)
         Try
-            Using connection = Storage.GetConnection(uu)
+            Using connection = Storage.GetConnection(m_filePath)
                 Using command = New SQLiteCommand(connection)
                     command.CommandText = String.Format(
                         CultureInfo.InvariantCulture,
@@ -262,7 +262,7 @@ Partial Public Class SnapShotStorage
         Try
             Dim result As IList(Of ProcessItem) = New List(Of ProcessItem)()
 
-            Using connection = Storage.GetConnection(uu)
+            Using connection = Storage.GetConnection(m_filePath)
                 Using command = New SQLiteCommand(connection)
                     command.CommandText = String.Format(CultureInfo.InvariantCulture, "SELECT * FROM {0}", "ProcessHistory")
 
@@ -413,7 +413,7 @@ Partial Public Class SnapShotStorage
                 table.Columns.Add("vtscandate")
                 table.Columns.Add("processpath")
 
-                Using connection = Storage.GetConnection(uu)
+                Using connection = Storage.GetConnection(m_filePath)
                     Using command = New SQLiteCommand(connection)
                         command.CommandText = String.Format(CultureInfo.InvariantCulture, "SELECT * FROM {0}", "ProcessHistory")
 
@@ -436,7 +436,7 @@ Partial Public Class SnapShotStorage
 
     Public Sub RemoveProcess(item As ProcessItem)
         Try
-            Using connection = Storage.GetConnection(uu)
+            Using connection = Storage.GetConnection(m_filePath)
                 Using command = New SQLiteCommand(connection)
                     command.CommandText = String.Format(CultureInfo.InvariantCulture, "DELETE FROM {0} WHERE {1}=@{1} and {2}=@{2}",
                                                         "ProcessHistory",
@@ -459,7 +459,7 @@ Partial Public Class SnapShotStorage
 
     Public Sub ClearAll()
         Try
-            Using connection = Storage.GetConnection(uu)
+            Using connection = Storage.GetConnection(m_filePath)
                 Using command = New SQLiteCommand(connection)
                     command.CommandText = String.Format(CultureInfo.InvariantCulture, "DELETE FROM {0}",
                                                         "ProcessHistory")
