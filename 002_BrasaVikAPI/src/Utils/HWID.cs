@@ -35,25 +35,25 @@ namespace BrasaVik.API.Utils
             String str = String.Empty;
             for (int index = 0; index < data.Count; ++index)
             {
-                Int32 num1 = data[index];
-                Int32 num2 = num1 & 15;
-                Int32 num3 = num1 >> 4 & 15;
-                if (num3 > 9)
+                Int32 value = data[index];
+                Int32 low = value & 15;
+                Int32 high = value >> 4 & 15;
+                if (high > 9)
                 {
-                    str += ((char) (num3 - 10 + 65)).ToString(CultureInfo.InvariantCulture);
+                    str += ((char) (high - 10 + 65)).ToString(CultureInfo.InvariantCulture);
                 }
                 else
                 {
-                    str += num3.ToString(CultureInfo.InvariantCulture);
+                    str += high.ToString(CultureInfo.InvariantCulture);
                 }
 
-                if (num2 > 9)
+                if (low > 9)
                 {
-                    str += ((char) (num2 - 10 + 65)).ToString(CultureInfo.InvariantCulture);
+                    str += ((char) (low - 10 + 65)).ToString(CultureInfo.InvariantCulture);
                 }
                 else
                 {
-                    str += num2.ToString(CultureInfo.InvariantCulture);
+                    str += low.ToString(CultureInfo.InvariantCulture);
                 }
 
                 if (index + 1 != data.Count && (index + 1) % 2 == 0)
