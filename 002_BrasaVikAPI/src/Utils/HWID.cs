@@ -18,19 +18,19 @@ namespace BrasaVik.API.Utils
                 return mMachineKey;
             }
 
-            return mMachineKey = EncyptString("CPU >> " + CPUID() + "\nBIOS >> " + BIOSID() + "\nBASE >> " +
+            return mMachineKey = HashString("CPU >> " + CPUID() + "\nBIOS >> " + BIOSID() + "\nBASE >> " +
                                               MotherboardID() + "\nVIDEO >> " + VideoID() +
                                               "\nMAC >> " + NetworkID());
         }
 
-        private static String EncyptString(String @string)
+        private static String HashString(String @string)
         {
             MD5CryptoServiceProvider md5CryptoServiceProvider = new MD5CryptoServiceProvider();
             Byte[] bytes = Encoding.ASCII.GetBytes(@string);
-            return EncyptString(md5CryptoServiceProvider.ComputeHash(bytes));
+            return ToHexString(md5CryptoServiceProvider.ComputeHash(bytes));
         }
 
-        private static String EncyptString(IList<Byte> data)
+        private static String ToHexString(IList<Byte> data)
         {
             String str = String.Empty;
             for (int index = 0; index < data.Count; ++index)
