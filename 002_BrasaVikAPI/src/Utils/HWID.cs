@@ -73,7 +73,7 @@ namespace BrasaVik.API.Utils
             String str = "";
             foreach (ManagementBaseObject instance in new ManagementClass(wmiClass).GetInstances())
             {
-                if (!(instance[wmiMustBeTrue].ToString() != "False") && !(str != ""))
+                if (instance[wmiMustBeTrue].ToString() == "False" && str == "")
                 {
                     try
                     {
@@ -94,7 +94,7 @@ namespace BrasaVik.API.Utils
             String str = "";
             foreach (ManagementBaseObject instance in new ManagementClass(wmiClass).GetInstances())
             {
-                if (!(str != ""))
+                if (str == "")
                 {
                     try
                     {
