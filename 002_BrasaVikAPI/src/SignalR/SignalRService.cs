@@ -12,7 +12,7 @@ namespace BrasaVik.API.SignalR
     public class SignalRService : IDisposable
     {
         private static readonly ILog log = LogManager.GetLogger(typeof(SignalRService));
-        private const string signalRUrlPath = "voodoohub";
+        private const string hubName = "voodoohub";
         private const string signalREndPointPath = "/signalr";
         private const string headerDeviceMachineIdKey = "X-VS-MASHINEID";
         private readonly string apiBaseUrl;
@@ -48,7 +48,7 @@ namespace BrasaVik.API.SignalR
                 hubConnection.Headers.Add("Authorization", Constants.HttpHeaderBearerName + token);
                 hubConnection.StateChanged += OnConnectionStateChanged;
                 
-                var proxy = hubConnection.CreateHubProxy(signalRUrlPath);
+                var proxy = hubConnection.CreateHubProxy(hubName);
                 proxy.Subscribe("Message");
                 proxy.On<JObject>("Process", (message) => OnReceiveMessage(message));
                 hubConnection.Start().Wait();
