@@ -71,7 +71,7 @@ namespace BrasaVik.API.SignalR
             doStopReconnecting = true;
         }
 
-        private async Task OnConnectionStateChanged()
+        private async Task Reconnect()
         {
             doStopReconnecting = false;
             while (!isDisposing && !isDisconnected && hubConnection != null && hubConnection.State != ConnectionState.Connected)
@@ -94,7 +94,7 @@ namespace BrasaVik.API.SignalR
 
             // SignalR Disconnected due to loss of network connectivity, port block, or even server restart
             if (stateChange.NewState == ConnectionState.Disconnected && doStopReconnecting) {
-                await OnConnectionStateChanged();
+                await Reconnect();
             }
         }
 
