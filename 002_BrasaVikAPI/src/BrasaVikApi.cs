@@ -447,10 +447,10 @@ namespace BrasaVik.API
         {
             Byte[] buffer = new byte[1024];
             List<Byte> bytes = new List<Byte>();
-            Int32 num;
-            while ((num = input.Read(buffer, 0, buffer.Length)) > 0)
+            Int32 count;
+            while ((count = input.Read(buffer, 0, buffer.Length)) > 0)
             {
-                for (Int32 i = 0; i < num; i++)
+                for (Int32 i = 0; i < count; i++)
                     bytes.Add(buffer[i]);
             }
 
