@@ -418,7 +418,6 @@ namespace BrasaVik.API
 
         private HttpWebRequest CreateRequest(String requesUri, String method, Object data = null)
         {
-            String str;
             HttpWebRequest httpWebRequest = (HttpWebRequest) WebRequest.Create(requesUri);
             httpWebRequest.Method = method;
             httpWebRequest.Timeout = 3000;
@@ -432,10 +431,10 @@ namespace BrasaVik.API
             if (data != null)
             {
                 httpWebRequest.ContentType = "application/json";
-                str = JsonConvert.SerializeObject(data);
+                String json = JsonConvert.SerializeObject(data);
                 using (Stream requestStream = httpWebRequest.GetRequestStream())
                 {
-                    Byte[] bytes = Encoding.UTF8.GetBytes(str);
+                    Byte[] bytes = Encoding.UTF8.GetBytes(json);
                     requestStream.Write(bytes, 0, bytes.Length);
                 }
             }
