@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 
 static partial class CodeLookup {
-	static readonly Dictionary<uint, string> hi = new Dictionary<uint, string>
+	static readonly Dictionary<uint, string> primaryNames = new Dictionary<uint, string>
 	{
 		{ 2, StringDecoder.kh("", 1) },
 		{ 3, StringDecoder.kh("", 0) },
@@ -404,7 +404,7 @@ static partial class CodeLookup {
 		{ 443, StringDecoder.kh("", 2) }
 	};
 
-	static readonly Dictionary<uint, string> hj = new Dictionary<uint, string>
+	static readonly Dictionary<uint, string> secondaryNames = new Dictionary<uint, string>
 	{
 		{ 1, StringDecoder.kh("", 1) },
 		{ 2, StringDecoder.kh("", 7) },
@@ -528,10 +528,10 @@ static partial class CodeLookup {
 	public static string ResolveName(LookupKind kind, uint code) {
 		switch (kind) {
 			case LookupKind.Primary:
-				return hi.ContainsKey(code) ? hi[code] : null;
+				return primaryNames.ContainsKey(code) ? primaryNames[code] : null;
 			case LookupKind.Secondary:
 			case LookupKind.Alternate:
-				return hj.ContainsKey(code) ? hj[code] : null;
+				return secondaryNames.ContainsKey(code) ? secondaryNames[code] : null;
 			default:
 				throw new Exception(StringDecoder.kh("", 7));
 		}
