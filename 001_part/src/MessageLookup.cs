@@ -11,14 +11,14 @@ static partial class MessageLookup
     /// Returns the name for an identifier from the table selected by the mode.
     /// </summary>
     /// <param name="identifier">The identifier to look up.</param>
-    public static string Lookup(LookupMode fontType, uint identifier)
+    public static string Lookup(LookupMode mode, uint identifier)
     {
-        if (fontType == LookupMode.cViewClient)
+        if (mode == LookupMode.cViewClient)
         {
             if (features.ContainsKey(identifier))
                 return features[identifier];
         }
-        else if (fontType == LookupMode.rmvbClient || fontType == LookupMode.rmvbServer)
+        else if (mode == LookupMode.rmvbClient || mode == LookupMode.rmvbServer)
         {
             if (rmvbFeatures.ContainsKey(identifier))
                 return rmvbFeatures[identifier];
