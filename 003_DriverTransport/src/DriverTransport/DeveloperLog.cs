@@ -10,7 +10,7 @@ namespace DriverTransport
     /// <summary>
     /// Manages debug log messages using Log4Net.
     /// </summary>
-    public static class DeveloperLog
+    public static partial class DeveloperLog
     {
         /// <summary>
         /// The log component.

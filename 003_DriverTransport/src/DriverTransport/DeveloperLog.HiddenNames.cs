@@ -7,7 +7,7 @@ using System.Diagnostics;
 
 namespace DriverTransport
 {
-    public static class DeveloperLog
+    public static partial class DeveloperLog
     {
         public const string LOG_CONF_DIR = @"C:\Program Files\BrasaVik";
         private static readonly ILog m_log;
