@@ -13,7 +13,7 @@ namespace DriverTransport
     /// Register and handle driver communication
     /// </summary>
     [EnvironmentPermission(SecurityAction.Demand, Unrestricted = true)]
-    public class DriverCommunication : IDisposable
+    public partial class DriverCommunication : IDisposable
     {
         private static DriverCommunication instance = null;
 

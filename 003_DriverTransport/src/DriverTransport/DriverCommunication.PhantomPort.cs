@@ -13,7 +13,7 @@ namespace DriverTransport
     /// Use DriverCommunication.GetInstance to start communication with the ShieldX service.
     /// </summary>
     [EnvironmentPermissionAttribute(SecurityAction.Demand, Unrestricted = true)]
-    public class DriverCommunication : IDisposable
+    public partial class DriverCommunication : IDisposable
     {
         //-------------------------------------------------------
         //Singleton pattern implementation
