@@ -5,7 +5,7 @@ using System.Security.Permissions;
 namespace DriverTransport
 {
     [Serializable()]
-    public class DriverCommunicationException : Exception, ISerializable
+    public partial class DriverCommunicationException : Exception, ISerializable
     {
         int _hresult;
 
