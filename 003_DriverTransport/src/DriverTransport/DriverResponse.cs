@@ -7,7 +7,7 @@ namespace DriverTransport
     /// <summary>
     /// Handle response from driver
     /// </summary>
-    public class DriverResponse
+    public partial class DriverResponse
     {
         private readonly nint overlappedPtr;
         private readonly nint port;

@@ -4,7 +4,7 @@ using System.Security.Permissions;
 
 namespace DriverTransport
 {
-    public class DriverResponse
+    public partial class DriverResponse
     {
         //-------------------------------------------------------
         //Outgoing data interface
