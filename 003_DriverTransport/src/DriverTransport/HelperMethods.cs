@@ -5,7 +5,7 @@ using System.Text;
 
 namespace DriverTransport
 {
-    public static class HelperMethods
+    public static partial class HelperMethods
     {
         internal static bool GetProcessName(uint pid, ref string buffer)
         {

@@ -5,7 +5,7 @@ using System.Security.Permissions;
 
 namespace DriverTransport
 {
-    public static class HelperMethods
+    public static partial class HelperMethods
     {
         private const int FACILITY_WIN32 = 7;
 
