@@ -6,7 +6,7 @@ using System.Security.Permissions;
 namespace DriverTransport
 {
     [EnvironmentPermission(SecurityAction.Demand, Unrestricted = true)]
-    public static class SafeAllocator
+    public static partial class SafeAllocator
     {
         static object syncLock = new object();
 

@@ -10,7 +10,7 @@ namespace DriverTransport
     /// This class helps to eliminate such a risk, since memory can be properly freed at application life time.
     /// </summary>
     [EnvironmentPermissionAttribute(SecurityAction.Demand, Unrestricted = true)]
-    public static class SafeAllocator
+    public static partial class SafeAllocator
     {
         static object sync = new object();
         static List<IntPtr> ptrs = new List<IntPtr>();
