@@ -70,7 +70,7 @@ namespace DriverTransport
 
             Marshal.Copy(buffer, 0, inBuffer, 16);
 
-            int hr = NativeMethods.FilterSendMessage((IntPtr)m_port, inBuffer, 16, IntPtr.Zero, 0, outBuffer);
+            int hr = NativeMethods.FilterSendMessage(m_port, inBuffer, 16, IntPtr.Zero, 0, outBuffer);
             SafeAllocator.FreeHGlobal(outBuffer);
             SafeAllocator.FreeHGlobal(inBuffer);
 
@@ -263,7 +263,7 @@ namespace DriverTransport
 
             Marshal.StructureToPtr(ov, pOverlapped, false);
 
-            int hresult = NativeMethods.FilterGetMessage((IntPtr)m_port,
+            int hresult = NativeMethods.FilterGetMessage(m_port,
                                                             buffer.AddrOfPinnedObject(),
                                                             Marshal.SizeOf(typeof(DriverMessage)), // at least sizeof(FILTER_MESSAGE_HEADER) + sizeof(MESSAGE_STRUCTURE)
                                                             pOverlapped
