@@ -95,7 +95,7 @@ namespace DriverTransport
             if (disposing)
                 GC.SuppressFinalize(this);
 
-            lock (s_overlappedList)
+            lock (s_requestsLock)
             {
                 foreach (var p in m_requests)
                 {
@@ -154,7 +154,7 @@ namespace DriverTransport
 
         private static readonly object s_lock = new object();
         private static DriverCommunication s_instance = null;
-        private static readonly object s_overlappedList = new object();
+        private static readonly object s_requestsLock = new object();
 
         /// <summary>
         /// Returns a singleton instance of DriverCommunication class that pairs with ShieldX driver.
@@ -206,7 +206,7 @@ namespace DriverTransport
                                                      , out pOverlapped
                                                      , Timeout.Infinite);
 
-                lock (s_overlappedList)
+                lock (s_requestsLock)
                 {
                     // Find the element in the list, pull it out, remove it from the list.
                     // Application will know it has been freed when a null object comes up.
@@ -276,7 +276,7 @@ namespace DriverTransport
                 throw new DriverCommunicationException(hresult, "Filter Get Message");
             }
 
-            lock (s_overlappedList)
+            lock (s_requestsLock)
             {
                 // Add to list so that memory can be freed from main thread if necessary.
                 m_requests.Add(pOverlapped, buffer);
