@@ -192,7 +192,7 @@ namespace DriverTransport
             IntPtr pOverlapped = IntPtr.Zero;
             GCHandle handle = new GCHandle();
 
-            bool retcode = false;
+            bool found = false;
 
             while (true)
             {
@@ -200,7 +200,7 @@ namespace DriverTransport
                 UIntPtr dwCompletionKey;
 
                 //Wait for any response from the driver.
-                bool hr = NativeMethods.GetQueuedCompletionStatus(m_completion
+                bool succeeded = NativeMethods.GetQueuedCompletionStatus(m_completion
                                                      , out dwNumberOfBytes
                                                      , out dwCompletionKey
                                                      , out pOverlapped
@@ -214,15 +214,15 @@ namespace DriverTransport
                     {
                         handle = m_requests[pOverlapped];
                         m_requests.Remove(pOverlapped);
-                        retcode = true;
+                        found = true;
                     }
                 }
 
-                if (hr && retcode)
+                if (succeeded && found)
                 {
                     return new DriverResponse(pOverlapped, handle, Port);
                 }
-                else if (retcode)
+                else if (found)
                 {
                     handle.Free();
                     SafeAllocator.FreeHGlobal(pOverlapped);
@@ -232,7 +232,7 @@ namespace DriverTransport
 
                 //Various errors may indicate of things like loaded must not be running or method being canceled by user, shutting down etc.
                 if (nError == ERROR_INVALID_HANDLE
-                    || !retcode)
+                    || !found)
                 {
                     return null; //No more response is pending
                 }
