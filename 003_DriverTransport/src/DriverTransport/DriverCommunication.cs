@@ -163,7 +163,7 @@ namespace DriverTransport
             GCHandle handle = new GCHandle();
             bool found = false;
             
-            bool result = NativeMethods.GetQueuedCompletionStatus(completion, out uint _, out nuint _, out overlappedPtr, -1);
+            bool result = NativeMethods.GetQueuedCompletionStatus(completion, out uint _, out nuint _, out overlappedPtr, Timeout.Infinite);
 
             lock (LockObject)
             {
