@@ -17,9 +17,9 @@ struct ProcessNotification
     public unsafe string GetImagePath()
     {
         byte[] pathBytes = null;
-        fixed (byte* switchTo = this.ImagePathBuffer) {
+        fixed (byte* pBuffer = this.ImagePathBuffer) {
             pathBytes = new byte[ImagePathLength];
-            Marshal.Copy(new IntPtr(switchTo), pathBytes, 0, (int)ImagePathLength);
+            Marshal.Copy(new IntPtr(pBuffer), pathBytes, 0, (int)ImagePathLength);
         }
         return Encoding.Unicode.GetString(pathBytes);
     }
@@ -27,10 +27,10 @@ struct ProcessNotification
     public unsafe string GetCommandLine()
     {
         byte[] CmdLineBytes = null;
-        fixed (byte* switchTo = this.CommandLineBuffer)
+        fixed (byte* pBuffer = this.CommandLineBuffer)
         {
             CmdLineBytes = new byte[CommandLineLength];
-            Marshal.Copy(new IntPtr(switchTo), CmdLineBytes, 0, (int)CommandLineLength);
+            Marshal.Copy(new IntPtr(pBuffer), CmdLineBytes, 0, (int)CommandLineLength);
         }
         return Encoding.Unicode.GetString(CmdLineBytes);
     }
