@@ -59,7 +59,6 @@ namespace DriverTransport
 
             fileSize = HelperMethods.GetFileSize(processImagePath);
 
-            handle = m_bufferHandle;
             // Free buffer for input, we don't need it anymore.
             handle.Free();
             // Free allocated memory for the overlapped structure.
