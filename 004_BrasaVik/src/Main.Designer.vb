@@ -62,7 +62,7 @@ Partial Public Class Main
         'TrayContextMenu
         '
         Me.TrayContextMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.msVSStatus, Me.msOptions, Me.bgHide1, Me.AlwaysOnToolStripMenuItem, Me.IgnorePossibleMaliciousProcessesToolStripMenuItem, Me.AutomaticDetectionToolStripMenuItem, Me.bgShow1, Me.TrainingModeOnToolStripMenuItem, Me.DisableToolStripMenuItem, Me.AutoReactivateToolStripMenuItem, Me.bgShow2, Me.HowItWorksToolStripMenuItem, Me.CheckForUpdateToolStripMenuItem, Me.bgShow3})
-        AddHandler Me.TrayContextMenu.Opening, AddressOf FormClosing1
+        AddHandler Me.TrayContextMenu.Opening, AddressOf TrayContextMenu_Opening
         AddHandler Me.TrayContextMenu.Closed, Sub() PopupIsOpen = False
         Me.msVSStatus.Text = ""
         Me.msOptions.Text = "Options"

@@ -15,7 +15,7 @@ Partial Public Class Main
     Private modeBeforeReactivate As VSMode
     'NotifyOFF Tracker
 
-    Private Sub FormClosing1(m As Object, o As System.ComponentModel.CancelEventArgs) Handles Me.FormClosing
+    Private Sub TrayContextMenu_Opening(m As Object, o As System.ComponentModel.CancelEventArgs) Handles Me.FormClosing
         PopupIsOpen = True
 
         If eh Then
