@@ -162,45 +162,6 @@ Partial Public Class Settings
     Private ReadOnly PathTextBox9 As Func(Of TextBox) = Function() PathBox9
     Private ReadOnly PathTextBox10 As Func(Of TextBox) = Function() PathBox10
 
-    ' The colour pickers of Settings.ColorPickers name the buttons of the pickers in Settings.Colours so
-    Private ReadOnly __n1246ef055d9bf4ab1c844b12 As Func(Of Button) = Function() btnChangeColour2
-    Private ReadOnly __nb5fdde87a1d6c03ded5f13b9 As Func(Of Button) = Function() btnChangeColour
-    Private ReadOnly __n526f1cb6170704566e25d4b8 As Func(Of Button) = Function() btnChangeColour2
-    Private ReadOnly __na803f6a238f4e5acb9bf65aa As Func(Of Button) = Function() btnAESkey
-    Private ReadOnly __n2934126c6c7a1a07109834c3 As Func(Of Button) = Function() btnSnapshotShortcut
-    Private ReadOnly __na220a6b39988b396b79fad24 As Func(Of Button) = Function() btnSaveNotes
-    Private ReadOnly __ne1cdc0427e0fca39c9abccea As Func(Of Button) = Function() btnGoodForward
-    Private ReadOnly __n82302be5e0691304ab379e59 As Func(Of Button) = Function() btnGoodBack
-    Private ReadOnly __nff37f25a0767ff8962505dbd As Func(Of Button) = Function() btnSvcStop
-    Private ReadOnly __n8ce6117f0cfdea91c5b6c71f As Func(Of Button) = Function() btnSvcStart
-    Private ReadOnly __n22833b59e340873f1f0bc196 As Func(Of Button) = Function() btnSvcRestart
-    Private ReadOnly __n21dee87225390ff589207f70 As Func(Of Button) = Function() btnStartupDeleteItem
-    Private ReadOnly __nbb3eb6b1b5ee344b44e79dbe As Func(Of Button) = Function() btnChangeColour
-    Private ReadOnly __n9160680b3292e0b4af02268c As Func(Of Button) = Function() btnStartupPath3
-    Private ReadOnly __nd372dfb260311b6b19c23353 As Func(Of Button) = Function() btnStartupPath4
-    Private ReadOnly __n2928dd2145a722998288bb6c As Func(Of Button) = Function() btnStartupPath5
-    Private ReadOnly __n803329c08b4b35e27994f311 As Func(Of Button) = Function() btnStartupPath6
-    Private ReadOnly __na9797c2dfe7366b28f4b1aa4 As Func(Of Button) = Function() btnStartupPath7
-    Private ReadOnly __n5fc62c0394f98c85c5667579 As Func(Of Button) = Function() btnStartupPath8
-    Private ReadOnly __nd0608e1fc39e7aa1cb52e8ff As Func(Of Button) = Function() btnStartupPath9
-    Private ReadOnly __n639cf11ab1789552fb7a712b As Func(Of Button) = Function() btnStartupPath10
-    Private ReadOnly __ne6ebae0f3bf1928a98088c6d As Func(Of Button) = Function() btnStartupPath11
-    Private ReadOnly __n6535f70af26267255c47d349 As Func(Of Button) = Function() btnStartupPath12
-    Private ReadOnly __nab490ab81dd883cdc5295c96 As Func(Of Button) = Function() btnStartupPath13
-    Private ReadOnly __n4a3df829d5a4f801633ff26b As Func(Of Button) = Function() btnStartupPath14
-    Private ReadOnly __n506c055879ed12e1f10c3489 As Func(Of Button) = Function() btnStartupPath15
-    Private ReadOnly __ne7e4ce67abb3e61fe432ca7b As Func(Of Button) = Function() btnStartupPath16
-    Private ReadOnly __n56031c4b4087dab978254e97 As Func(Of Button) = Function() btnGoodForward
-    Private ReadOnly __nb680de213306d5db1477fee1 As Func(Of Button) = Function() btnGoodBack
-    Private ReadOnly __nc46314a0a7a6f628506f6d86 As Func(Of Button) = Function() btnSvcStop
-    Private ReadOnly __naedfba34553e64a42e9543d1 As Func(Of Button) = Function() btnSvcStart
-    Private ReadOnly __n9e125a1eb9536b3ced6edba1 As Func(Of Button) = Function() btnSvcRestart
-    Private ReadOnly __ndb4257d2f1e8c39d10bad122 As Func(Of Button) = Function() btnAESkey
-    Private ReadOnly __n0fa58377a3baed4efad3469e As Func(Of Button) = Function() btnSnapshotShortcut
-    Private ReadOnly __naa61f70167271d158c96e048 As Func(Of Button) = Function() btnSaveNotes
-    Private ReadOnly __n8ea4971dbf9199207935500b As Func(Of Button) = Function() btnStartupDeleteItem
-    Private ReadOnly __n8bf17418c2f35df4ff95685f As Func(Of Button) = Function() btnChangeColour2
-
     Private Sub InitializeComponent()
         components = New System.ComponentModel.Container()
         ' Every control field of every version is made, named as its field
