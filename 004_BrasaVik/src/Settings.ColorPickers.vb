@@ -1,82 +1,82 @@
 Partial Public Class Settings
     Inherits System.Windows.Forms.Form
 
-    Dim aeq As String
-    Dim aeq2 As String
-    Dim aer As Integer
+    Dim previousHighColor As String
+    Dim previousBackColor As String
+    Dim undoablePick As Integer
 
     Private Sub PickHighlightColor(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If (e.Button = Windows.Forms.MouseButtons.Left) Then
             If Me.btnChangeColour2.Text = au.aja("", 5) Then
                 Me.btnChangeColour2.Text = au.aja("", 6)
-                q.im = aeq
-                Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnAESkey.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSnapshotShortcut.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSaveNotes.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnChangeColour2.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnGoodForward.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnGoodBack.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSvcStop.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSvcStart.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSvcRestart.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnStartupDeleteItem.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnChangeColour.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnStartupPath3.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnAESkey.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSnapshotShortcut.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSaveNotes.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnChangeColour2.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnGoodForward.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnGoodBack.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSvcStop.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSvcStart.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnSvcRestart.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnStartupDeleteItem.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnChangeColour.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnStartupPath3.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(aeq)
-                Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(aeq)
+                Globals.HighColor = previousHighColor
+                Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnAESkey.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSnapshotShortcut.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSaveNotes.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnChangeColour2.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnGoodForward.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnGoodBack.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSvcStop.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSvcStart.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSvcRestart.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnStartupDeleteItem.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnChangeColour.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnStartupPath3.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnAESkey.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSnapshotShortcut.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSaveNotes.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnChangeColour2.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnGoodForward.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnGoodBack.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSvcStop.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSvcStart.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnSvcRestart.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnStartupDeleteItem.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnChangeColour.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnStartupPath3.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
+                Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(previousHighColor)
             Else
-                Me.btnChangeColour2.FlatAppearance.BorderColor = Drawing.ColorTranslator.FromHtml(q.im)
+                Me.btnChangeColour2.FlatAppearance.BorderColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
                 Using dialog = New ColorDialog()
-                    dialog.Color = Drawing.ColorTranslator.FromHtml(q.im)
+                    dialog.Color = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
                     If Not (dialog.ShowDialog() <> Windows.Forms.DialogResult.OK) Then
-                        aeq = q.im
+                        previousHighColor = Globals.HighColor
                         Dim chosen As System.Drawing.Color = dialog.Color
-                        q.im = CStr(chosen.ToArgb())
-                        Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnAESkey.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSnapshotShortcut.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSaveNotes.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnChangeColour2.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnGoodForward.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnGoodBack.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSvcStop.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSvcStart.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSvcRestart.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnStartupDeleteItem.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnChangeColour.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnStartupPath3.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnAESkey.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSnapshotShortcut.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSaveNotes.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnChangeColour2.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnGoodForward.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnGoodBack.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSvcStop.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSvcStart.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnSvcRestart.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnStartupDeleteItem.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnChangeColour.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnStartupPath3.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(q.im)
-                        aer = 5
+                        Globals.HighColor = CStr(chosen.ToArgb())
+                        Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnAESkey.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSnapshotShortcut.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSaveNotes.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnChangeColour2.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnGoodForward.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnGoodBack.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSvcStop.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSvcStart.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSvcRestart.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnStartupDeleteItem.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnChangeColour.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnStartupPath3.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnAESkey.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSnapshotShortcut.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSaveNotes.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnChangeColour2.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnGoodForward.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnGoodBack.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSvcStop.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSvcStart.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnSvcRestart.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnStartupDeleteItem.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnChangeColour.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnStartupPath3.FlatAppearance.MouseDownBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
+                        undoablePick = 5
                     End If
                 End Using
             End If
-        ElseIf (e.Button = Windows.Forms.MouseButtons.Right And aer = 5) Then
+        ElseIf (e.Button = Windows.Forms.MouseButtons.Right And undoablePick = 5) Then
             Me.btnChangeColour2.Text = au.aja("", 7)
-            aer = 0
+            undoablePick = 0
         End If
     End Sub
 
@@ -84,70 +84,70 @@ Partial Public Class Settings
         If (e.Button = Windows.Forms.MouseButtons.Left) Then
             If Me.btnChangeColour.Text = au.aja("", 3) Then
                 Me.btnChangeColour.Text = au.aja("", 2)
-                q.ip = aeq2
-                Me.btnStartupPath4.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath5.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath6.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath7.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath8.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath9.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath10.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath11.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath12.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath13.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath14.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath15.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupPath16.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnGoodForward.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnGoodBack.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnSvcStop.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnSvcStart.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnSvcRestart.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnAESkey.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnSnapshotShortcut.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnSaveNotes.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnStartupDeleteItem.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnChangeColour.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
-                Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(aeq2)
+                Globals.BackColor = previousBackColor
+                Me.btnStartupPath4.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath5.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath6.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath7.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath8.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath9.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath10.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath11.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath12.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath13.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath14.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath15.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupPath16.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnGoodForward.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnGoodBack.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnSvcStop.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnSvcStart.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnSvcRestart.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnAESkey.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnSnapshotShortcut.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnSaveNotes.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnStartupDeleteItem.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnChangeColour.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
+                Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(previousBackColor)
             Else
-                Me.btnChangeColour.FlatAppearance.BorderColor = Drawing.ColorTranslator.FromHtml(q.ip)
+                Me.btnChangeColour.FlatAppearance.BorderColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
                 Using dialog = New ColorDialog()
-                    dialog.Color = Drawing.ColorTranslator.FromHtml(q.ip)
+                    dialog.Color = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
                     If Not (dialog.ShowDialog() <> Windows.Forms.DialogResult.OK) Then
-                        aeq2 = q.ip
+                        previousBackColor = Globals.BackColor
                         Dim chosen As System.Drawing.Color = dialog.Color
-                        q.ip = CStr(chosen.ToArgb())
-                        Me.btnStartupPath4.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath5.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath6.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath7.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath8.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath9.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath10.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath11.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath12.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath13.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath14.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath15.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupPath16.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnGoodForward.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnGoodBack.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnSvcStop.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnSvcStart.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnSvcRestart.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnAESkey.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnSnapshotShortcut.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnSaveNotes.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnStartupDeleteItem.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnChangeColour.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(q.ip)
-                        aer = 6
+                        Globals.BackColor = CStr(chosen.ToArgb())
+                        Me.btnStartupPath4.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath5.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath6.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath7.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath8.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath9.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath10.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath11.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath12.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath13.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath14.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath15.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupPath16.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnGoodForward.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnGoodBack.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnSvcStop.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnSvcStart.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnSvcRestart.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnAESkey.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnSnapshotShortcut.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnSaveNotes.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnStartupDeleteItem.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnChangeColour.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
+                        undoablePick = 6
                     End If
                 End Using
             End If
-        ElseIf (e.Button = Windows.Forms.MouseButtons.Right And aer = 6) Then
+        ElseIf (e.Button = Windows.Forms.MouseButtons.Right And undoablePick = 6) Then
             Me.btnChangeColour.Text = au.aja("", 4)
-            aer = 0
+            undoablePick = 0
         End If
     End Sub
 

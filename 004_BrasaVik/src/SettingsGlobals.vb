@@ -298,29 +298,6 @@ Public NotInheritable Class ProcessScan
     End Sub
 End Class
 
-''' <summary>
-''' Colours of the pickers in Settings.ColorPickers: highlight (im) and background (ip), as Globals keeps them.
-''' </summary>
-Friend NotInheritable Class q
-    Public Shared Property im As String
-        Get
-            Return Globals.HighColor
-        End Get
-        Set(value As String)
-            Globals.HighColor = value
-        End Set
-    End Property
-
-    Public Shared Property ip As String
-        Get
-            Return Globals.BackColor
-        End Get
-        Set(value As String)
-            Globals.BackColor = value
-        End Set
-    End Property
-End Class
-
 ' Holders of hidden texts: they decode nothing.
 Public NotInheritable Class StringVault
     Public Shared Function GetString(text As String, n As Integer) As String
