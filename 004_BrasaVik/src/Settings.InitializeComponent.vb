@@ -261,8 +261,8 @@ Partial Public Class Settings
         AddHandler btnSave.Click, Sub() SaveSettings()
         AddHandler btnResetConfig.Click, AddressOf btnResetConfig_Click
         AddHandler btnClearScanHistory.Click, AddressOf btnClearScanHistory_Click
-        AddHandler btnFullReset.Click, Sub() Aetherry()
-        AddHandler btnCheckUpdates.Click, AddressOf AnyNumberIM1SoInsaneRightNow
+        AddHandler btnFullReset.Click, Sub() FullReset()
+        AddHandler btnCheckUpdates.Click, AddressOf CheckForUpdates_Click
         AddHandler btnBackupSettings.Click, AddressOf BackupSettings_Click
         AddHandler btnBackupVSProtectedFiles.Click, AddressOf BackupVSProtectedFiles_Click
         AddHandler btnRestoreSettings.Click, AddressOf btnRestoreSettings_Click

@@ -11,7 +11,7 @@ Partial Public Class Settings
     '*Settings Buttons
 
     'Reset
-    Private Sub Aetherry()
+    Private Sub FullReset()
         Try
             Dim mResult As DialogResult = MessageBox.Show(StringVault.GetString("", 4), StringVault.GetString("", 4), MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
             If mResult = DialogResult.Yes Then
@@ -67,7 +67,7 @@ Partial Public Class Settings
     Private Sub DeleteSettingsButton_Click(sender As Object, e As EventArgs)
     End Sub
 
-    Private Sub AnyNumberIM1SoInsaneRightNow(sender As Object, e As EventArgs)
+    Private Sub CheckForUpdates_Click(sender As Object, e As EventArgs)
         _Main.ignoreUpdateNotify = False
         _Main.UpdateCheck()
     End Sub
