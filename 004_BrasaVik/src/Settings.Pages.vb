@@ -10,7 +10,7 @@ Partial Public Class Settings
     Private Sub ShowMonitorPage()
         If AppState.CompactView Then
 
-            aes = True
+            pageFillsWindow = True
             For Each J In {Sub() DisableNavButtons(), Sub() pnl_MainPane.Size = New Size(Me.Width - 8, Me.Height - btn_Apps.Top - 4), Sub() pnl_MainPane.Left = btn_Apps.Left + 4, Sub() dgvMonitor.Size = pnl_MainPane.Size, Sub() dgvMonitor.Location = New Point(0, 0)}
                 J.Invoke()
             Next
@@ -25,7 +25,7 @@ Partial Public Class Settings
 
         Else
 
-            aes = False
+            pageFillsWindow = False
             AppState.CurrentPage = 11
 
             For Each Y In {Sub() ShowNavPanel(), Sub() pnl_Nav.ForeColor = ColorTranslator.FromHtml(AppState.NavActiveForeColor), Sub() pnl_Nav.BackColor = ColorTranslator.FromHtml(AppState.NavActiveBackColor), Sub() UsrMonSubMenu.Visible = False}

@@ -3,7 +3,7 @@ Imports System.Security.Principal
 Partial Public Class Settings
     Inherits Form
 
-    Dim aes As Boolean
+    Dim pageFillsWindow As Boolean
 
     Private Sub lbAlertSub_Click(ByVal lbAlert As Object, ByVal e As EventArgs)
         If lbTitle.Text = translation.attack Then 'Attack Alert
@@ -193,7 +193,7 @@ Partial Public Class Settings
 
     Private Sub Panel7LoadData()
         If detailedView Then
-            aes = True
+            pageFillsWindow = True
             HideAllPanels()
 
             Me.pnSnapshot.Size = New Size(Me.Width - 8, Me.Height - Me.lbMain.Top - 4)
@@ -206,7 +206,7 @@ Partial Public Class Settings
             tbAction.Visible = False
             lbAlert.Text = ""
         Else
-            aes = False
+            pageFillsWindow = False
             curPanelIndex = 7
             ResetTabColors()
 
@@ -247,7 +247,7 @@ Partial Public Class Settings
 
     Private Sub Panel8LoadData()
         If detailedView Then
-            aes = True
+            pageFillsWindow = True
             HideAllPanels()
 
             Me.pnUserLog.Size = New Size(Me.Width - 8, Me.Height - Me.lbMain.Top - 4)
@@ -260,7 +260,7 @@ Partial Public Class Settings
             tbAction.Visible = False
             lbAlert.Text = ""
         Else
-            aes = False
+            pageFillsWindow = False
             curPanelIndex = 8
             ResetTabColors()
 
@@ -305,7 +305,7 @@ Partial Public Class Settings
 
     Private Sub Panel9LoadData()
         If detailedView Then
-            aes = True
+            pageFillsWindow = True
             HideAllPanels()
 
             Me.pnCommandLines.Size = New Size(Me.Width - 8, Me.Height - Me.lbMain.Top - 4)
@@ -315,7 +315,7 @@ Partial Public Class Settings
 
             btnRemoveSelected.Visible = False
         Else
-            aes = False
+            pageFillsWindow = False
             curPanelIndex = 9
             ResetTabColors()
 
