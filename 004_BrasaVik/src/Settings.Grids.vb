@@ -138,13 +138,13 @@ Partial Public Class Settings
 		Next
 	End Sub
 	Private Sub RemoveFromSnapshotsToolStripMenuItem_Click(sender As Object, e As EventArgs)
-		Dim path As String = Allowed.Rows(hti.RowIndex).Cells(0).Value
-		Dim result As String = Allowed.Rows(hti.RowIndex).Cells(1).Value
+		Dim processName As String = Allowed.Rows(hti.RowIndex).Cells(0).Value
+		Dim processPath As String = Allowed.Rows(hti.RowIndex).Cells(1).Value
 		Dim hash_sha256 As String = Allowed.Rows(hti.RowIndex).Cells(2).Value
 		Dim id As Integer = 0
-		Dim Process As New ProcessItem(id, path, result, hash_sha256, Nothing)
+		Dim Process As New ProcessItem(id, processName, processPath, hash_sha256, Nothing)
 
-		If MessageBox.Show(My.Strings.DoYouWantToDeleteThisSnapshoot & result, My.Strings.DoYouWantToDeleteThisSnapshoot, _
+		If MessageBox.Show(My.Strings.DoYouWantToDeleteThisSnapshoot & processPath, My.Strings.DoYouWantToDeleteThisSnapshoot, _
 					MessageBoxButtons.YesNo) = DialogResult.Yes Then
 			Allowed.Rows.Remove(Allowed.Rows(hti.RowIndex))
 			CommonDb.RemoveSnapshots(Process)
@@ -156,13 +156,13 @@ Partial Public Class Settings
 		Me.Refresh()
 	End Sub
 	Private Sub RemoveFromRuleListToolStripMenuItem1_Click(sender As Object, e As EventArgs)
-		Dim path As String = Allowed.Rows(hti.RowIndex).Cells(0).Value
-		Dim result As String = Allowed.Rows(hti.RowIndex).Cells(1).Value
+		Dim processName As String = Allowed.Rows(hti.RowIndex).Cells(0).Value
+		Dim processPath As String = Allowed.Rows(hti.RowIndex).Cells(1).Value
 		Dim hash_sha256 As String = Allowed.Rows(hti.RowIndex).Cells(2).Value
 		Dim id As Integer = 0
-		Dim Process As New ProcessItem(id, path, result, hash_sha256, Nothing)
+		Dim Process As New ProcessItem(id, processName, processPath, hash_sha256, Nothing)
 
-		If MessageBox.Show(My.Strings.DoyouWanttoRemoveProcess & result, My.Strings.DoYouWantToRemoveProcess, _
+		If MessageBox.Show(My.Strings.DoyouWanttoRemoveProcess & processPath, My.Strings.DoYouWantToRemoveProcess, _
 					MessageBoxButtons.YesNo) = DialogResult.Yes Then
 			Allowed.Rows.Remove(Allowed.Rows(hti.RowIndex))
 			CommonDb.RemoveSnapshots(Process)
@@ -174,13 +174,13 @@ Partial Public Class Settings
 		Me.Refresh()
 	End Sub
 	Private Sub DenyFileHashToolStripMenuItem_Click(sender As Object, e As EventArgs)
-		Dim path As String = Log.Rows(hti.RowIndex).Cells(2).Value
-		Dim result As String = Log.Rows(hti.RowIndex).Cells(3).Value
+		Dim processName As String = Log.Rows(hti.RowIndex).Cells(2).Value
+		Dim processPath As String = Log.Rows(hti.RowIndex).Cells(3).Value
 		Dim hash_sha256 As String = Log.Rows(hti.RowIndex).Cells(4).Value
 		Dim id As Integer = 0
-		Dim Process As New ProcessItem(id, path, result, hash_sha256, Nothing)
+		Dim Process As New ProcessItem(id, processName, processPath, hash_sha256, Nothing)
 
-		If MessageBox.Show(My.Strings.DoYouReallyWantToAddThheFile & result, My.Strings.DoyouWanttoDenythefileagain, _
+		If MessageBox.Show(My.Strings.DoYouReallyWantToAddThheFile & processPath, My.Strings.DoyouWanttoDenythefileagain, _
 					MessageBoxButtons.YesNo) = DialogResult.Yes Then
 			CommonDb.InsertCaught(Process)
 
@@ -190,13 +190,13 @@ Partial Public Class Settings
 		Me.Refresh()
 	End Sub
 	Private Sub DenyProcessHashToolStripMenuItem_Click(sender As Object, e As EventArgs)
-		Dim path As String = Log.Rows(hti.RowIndex).Cells(2).Value
-		Dim result As String = Log.Rows(hti.RowIndex).Cells(3).Value
+		Dim processName As String = Log.Rows(hti.RowIndex).Cells(2).Value
+		Dim processPath As String = Log.Rows(hti.RowIndex).Cells(3).Value
 		Dim hash_sha256 As String = Log.Rows(hti.RowIndex).Cells(4).Value
 		Dim id As Integer = 0
-		Dim Process As New ProcessItem(id, path, result, hash_sha256, Nothing)
+		Dim Process As New ProcessItem(id, processName, processPath, hash_sha256, Nothing)
 
-		If MessageBox.Show(My.Strings.DoYouReallyWantToAddThheProcess & result, My.Strings.DoyouWanttoDenythefileagain, _
+		If MessageBox.Show(My.Strings.DoYouReallyWantToAddThheProcess & processPath, My.Strings.DoyouWanttoDenythefileagain, _
 					MessageBoxButtons.YesNo) = DialogResult.Yes Then
 			CommonDb.InsertCaught(Process)
 
