@@ -243,7 +243,7 @@ Partial Public Class Settings
         ' Quarantine: restore, delete, remove the record, clear all
         ContextMenuStrip2.Items.AddRange({RestoreToolStripMenuItem, DeleteToolStripMenuItem, DeleteRecordToolStripMenuItem})
         ContextMenuStrip1.Items.Add(ClearQuarantineToolStripMenuItem)
-        AddHandler dgvQuarantinedFiles.MouseDown, AddressOf AdministrationMethod
+        AddHandler dgvQuarantinedFiles.MouseDown, AddressOf QuarantineGrid_MouseDown
         AddHandler dgvQuarantinedFiles.MouseWheel, AddressOf pnlQuarantine_MouseWheel
         AddHandler RestoreToolStripMenuItem.Click, AddressOf Quarantine_moveitemtooriginal
         AddHandler DeleteToolStripMenuItem.Click, AddressOf Quarantine_removeitem
@@ -267,7 +267,7 @@ Partial Public Class Settings
         AddHandler btnBackupVSProtectedFiles.Click, AddressOf BackupVSProtectedFiles_Click
         AddHandler btnRestoreSettings.Click, AddressOf btnRestoreSettings_Click
         AddHandler btnRestoreVSProtectedFiles.Click, AddressOf btnRestoreVSProtectedFiles_Click
-        AddHandler btnSaveExclusions.Click, AddressOf ToogleControlBox
+        AddHandler btnSaveExclusions.Click, AddressOf SaveExclusions_Click
         AddHandler btnDefaultExclusions.Click, AddressOf DefaultSettingUsingTextbox
         AddHandler WatchFolderPathTextBox.MouseDoubleClick, AddressOf WatchFoldersMethod
         AddHandler ExcludeFilePathTextBox.MouseDoubleClick, AddressOf ExcludeFileMethod

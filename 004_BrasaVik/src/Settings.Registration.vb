@@ -91,7 +91,7 @@ Partial Public Class Settings
         End Using
     End Sub
 
-    Private Sub ToogleControlBox(sender As Object, e As EventArgs)
+    Private Sub SaveExclusions_Click(sender As Object, e As EventArgs)
 
         If Me.ExcludeFilesTextBox.Text = Me.WatchFoldersTextBox.Text Then
             If Me.WatchFoldersTextBox.Text = String.Empty Then
@@ -283,7 +283,7 @@ Partial Public Class Settings
         End If
     End Sub
 
-    Private Sub AdministrationMethod(ByVal m As Object, ByVal o As MouseEventArgs)
+    Private Sub QuarantineGrid_MouseDown(ByVal m As Object, ByVal o As MouseEventArgs)
 
         'advanced snapshot
         If o.Button = Windows.Forms.MouseButtons.Left Or o.Button = Windows.Forms.MouseButtons.Right Then
