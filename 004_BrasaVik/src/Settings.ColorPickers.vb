@@ -40,10 +40,9 @@ Partial Public Class Settings
                 Me.btnChangeColour2.FlatAppearance.BorderColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
                 Using dialog = New ColorDialog()
                     dialog.Color = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
-                    If Not (dialog.ShowDialog() <> Windows.Forms.DialogResult.OK) Then
+                    If dialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
                         previousHighColor = Globals.HighColor
-                        Dim chosen As System.Drawing.Color = dialog.Color
-                        Globals.HighColor = CStr(chosen.ToArgb())
+                        Globals.HighColor = CStr(dialog.Color.ToArgb())
                         Me.btnChangeColour2.BackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
                         Me.btnAESkey.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
                         Me.btnSnapshotShortcut.FlatAppearance.MouseOverBackColor = Drawing.ColorTranslator.FromHtml(Globals.HighColor)
@@ -113,10 +112,9 @@ Partial Public Class Settings
                 Me.btnChangeColour.FlatAppearance.BorderColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
                 Using dialog = New ColorDialog()
                     dialog.Color = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
-                    If Not (dialog.ShowDialog() <> Windows.Forms.DialogResult.OK) Then
+                    If dialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
                         previousBackColor = Globals.BackColor
-                        Dim chosen As System.Drawing.Color = dialog.Color
-                        Globals.BackColor = CStr(chosen.ToArgb())
+                        Globals.BackColor = CStr(dialog.Color.ToArgb())
                         Me.btnStartupPath4.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
                         Me.btnStartupPath5.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)
                         Me.btnStartupPath6.BackColor = Drawing.ColorTranslator.FromHtml(Globals.BackColor)

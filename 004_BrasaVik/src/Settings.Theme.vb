@@ -234,7 +234,6 @@ Partial Public Class Settings
     End Sub
 
     Private Sub btnPanels_MouseUp(m As Object, o As MouseEventArgs)
-        Dim t As Drawing.Color
         If o.Button = MouseButtons.Left Then
             If btnPanels.Text = "" Then
                 btnPanels.Text = ""
@@ -248,8 +247,7 @@ Partial Public Class Settings
                     s.Color = Drawing.ColorTranslator.FromHtml(UIColors.FormPanelBackground)
                     If s.ShowDialog() = Windows.Forms.DialogResult.OK Then
                         previousPanelColor = UIColors.FormPanelBackground
-                        t = s.Color
-                        UIColors.FormPanelBackground = CStr(t.ToArgb())
+                        UIColors.FormPanelBackground = CStr(s.Color.ToArgb())
                         Me.BackColor = Drawing.ColorTranslator.FromHtml(UIColors.FormPanelBackground)
                         btnPanels.BackColor = Drawing.ColorTranslator.FromHtml(UIColors.FormPanelBackground)
                         panelContent.BackColor = Drawing.ColorTranslator.FromHtml(UIColors.FormPanelBackground)
