@@ -133,7 +133,7 @@ Partial Public Class UserPrompt
             End If
 
             '//////////////// HIDE CODE TIMER /////////////////////
-            If Config.CountdownEnabled = False = True Then Label10.Visible = False : Label6.Visible = False
+            If Not Config.CountdownEnabled Then Label10.Visible = False : Label6.Visible = False
             '//////////////// HIDE CODE TIMER /////////////////////
 
             If (newProcess.ProcessPath.StartsWith("UNC_C:")) Then
