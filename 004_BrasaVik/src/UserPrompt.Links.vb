@@ -49,14 +49,12 @@ Partial Public Class UserPrompt
     End Sub
 
     Private Sub PictureBoxWhiteList_MouseEnter(m As Object, o As EventArgs)
-        Dim bm As Bitmap = My.Resources.cross_box_active
-        PictureBoxWhiteList.BackgroundImage = bm
+        PictureBoxWhiteList.BackgroundImage = My.Resources.cross_box_active
         draggingCrossButton = True
     End Sub
 
     Private Sub PictureBoxWhiteList_MouseLeave(m As Object, o As EventArgs)
-        Dim bm As Bitmap = My.Resources.cross_box_idle
-        PictureBoxWhiteList.BackgroundImage = bm
+        PictureBoxWhiteList.BackgroundImage = My.Resources.cross_box_idle
         If Not Me.ClientRectangle.Contains(Me.PointToClient(Control.MousePosition)) Then
             draggingCrossButton = False
         End If

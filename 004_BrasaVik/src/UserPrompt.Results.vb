@@ -172,11 +172,9 @@ Partial Public Class UserPrompt
 
             _Main.StopBlinkTimer()
             _Main.HideProgressBar()
-            Dim size As Size = New Size(550, 350)
-            Me.Size = size
+            Me.Size = New Size(550, 350)
 
-            Dim origin As Point = New Point(0, 0)
-            Dim workingArea As Rectangle = Screen.GetWorkingArea(origin)
+            Dim workingArea As Rectangle = Screen.GetWorkingArea(New Point(0, 0))
             Dim promptLeft As Integer = workingArea.Width - Me.Width
             Dim promptTop As Integer = workingArea.Height - Me.Height
             Me.Location = New Point(promptLeft, promptTop)
