@@ -163,16 +163,16 @@ Partial Public Class Settings
     End Sub
 
     Private Sub btnRestoreVSProtectedFiles_Click(sender As Object, e As EventArgs)
-        Using ScanHistory As OpenFileDialog = New OpenFileDialog()
-            ScanHistory.Title = ""
-            ScanHistory.InitialDirectory = VariablesSD.BrasaVikDirectory
-            ScanHistory.Filter = "BrasaVik Protected Files(VSProtectedFiles.db)|VSProtectedFiles.db"
-            ScanHistory.FilterIndex = 2
-            ScanHistory.RestoreDirectory = True
-            If ScanHistory.ShowDialog() = DialogResult.Cancel Then
+        Using ImportProtectedFiles As OpenFileDialog = New OpenFileDialog()
+            ImportProtectedFiles.Title = ""
+            ImportProtectedFiles.InitialDirectory = VariablesSD.BrasaVikDirectory
+            ImportProtectedFiles.Filter = "BrasaVik Protected Files(VSProtectedFiles.db)|VSProtectedFiles.db"
+            ImportProtectedFiles.FilterIndex = 2
+            ImportProtectedFiles.RestoreDirectory = True
+            If ImportProtectedFiles.ShowDialog() = DialogResult.Cancel Then
                 Return
             End If
-            Dim Path = System.IO.Path.GetFullPath(ScanHistory.FileName)
+            Dim Path = System.IO.Path.GetFullPath(ImportProtectedFiles.FileName)
             Dim VSProtectedFilesPath As String = Variables.GetVSProtectedFilesPath()
             If File.Exists(VSProtectedFilesPath) AndAlso MessageBox.Show("", "", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes Then
                 Return
