@@ -50,8 +50,8 @@ Partial Public Class Settings
 
         dgvMonitor.Rows.Clear()
 
-        For Each OM As UserLogItem In UserLog.GetEntries(CurrentUserSid())
-            dgvMonitor.Rows.Add(OM.DateTime, OM.Process, OM.Path, OM.Hash)
+        For Each entry As UserLogItem In UserLog.GetEntries(CurrentUserSid())
+            dgvMonitor.Rows.Add(entry.DateTime, entry.Process, entry.Path, entry.Hash)
         Next
 
         dgvMonitor.Sort(dgvMonitor.Columns(0), ListSortDirection.Descending)
