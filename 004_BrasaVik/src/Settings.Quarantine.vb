@@ -13,14 +13,14 @@ Partial Class Settings
     Private Sub Quarantine_moveitemtooriginal(sender As Object, e As EventArgs)
         Try
             Dim filename As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(1).Value
-            Dim hash As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(2).Value
-            Dim path As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(3).Value
+            Dim path As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(2).Value
+            Dim hash As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(3).Value
             Dim VirusFile As String = AppLocation() & "\quarantineStorage\" & filename & ".vir"
-            If MessageBox.Show("You are about to restore the file to its original path:" & vbNewLine & hash, "Do you wish to continue?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
+            If MessageBox.Show("You are about to restore the file to its original path:" & vbNewLine & path, "Do you wish to continue?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                 If IO.File.Exists(VirusFile) Then
-                    FileIO.FileSystem.MoveFile(VirusFile, hash)
+                    FileIO.FileSystem.MoveFile(VirusFile, path)
                 End If
-                _Main.quarantineStorage.RemoveItem(New UserLogItem(DateTime.Now, "", "Restored", filename, hash, path))
+                _Main.quarantineStorage.RemoveItem(New UserLogItem(DateTime.Now, "", "Restored", filename, path, hash))
             Else
                 Exit Sub
             End If
@@ -33,14 +33,14 @@ Partial Class Settings
     Private Overloads Sub Quarantine_removeitem(sender As Object, e As EventArgs)
         Try
             Dim filename As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(1).Value
-            Dim hash As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(2).Value
-            Dim path As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(3).Value
+            Dim path As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(2).Value
+            Dim hash As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(3).Value
             Dim VirusFile As String = AppLocation() & "\quarantineStorage\" & filename & ".vir"
-            If MessageBox.Show("You are about to remove the item from the quarantine:" & vbNewLine & hash, "Do you wish to continue?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
+            If MessageBox.Show("You are about to remove the item from the quarantine:" & vbNewLine & path, "Do you wish to continue?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                 If IO.File.Exists(VirusFile) Then
                     FileIO.FileSystem.DeleteFile(VirusFile)
                 End If
-                _Main.quarantineStorage.RemoveItem(New UserLogItem(DateTime.Now, "", "Deleted", filename, hash, path))
+                _Main.quarantineStorage.RemoveItem(New UserLogItem(DateTime.Now, "", "Deleted", filename, path, hash))
             Else
                 Exit Sub
             End If
@@ -53,14 +53,14 @@ Partial Class Settings
     Private Overloads Sub Quarantine_removeitemfromONLYrecord(sender As Object, e As EventArgs)
         Try
             Dim filename As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(1).Value
-            Dim hash As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(2).Value
-            Dim path As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(3).Value
+            Dim path As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(2).Value
+            Dim hash As String = dgvQuarantinedFiles.Rows(QuarantineEntry.RowIndex).Cells(3).Value
             Dim VirusFile As String = AppLocation() & "\quarantineStorage\" & filename & ".vir"
-            If MessageBox.Show("You are about to remove the item from the quarantine:" & vbNewLine & hash, "Do you wish to continue?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
+            If MessageBox.Show("You are about to remove the item from the quarantine:" & vbNewLine & path, "Do you wish to continue?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                 If IO.File.Exists(VirusFile) Then
                     FileIO.FileSystem.DeleteFile(VirusFile)
                 End If
-                _Main.quarantineStorage.RemoveItem(New UserLogItem(DateTime.Now, "", "DeletedEntry", filename, hash, path))
+                _Main.quarantineStorage.RemoveItem(New UserLogItem(DateTime.Now, "", "DeletedEntry", filename, path, hash))
             Else
                 Exit Sub
             End If

@@ -331,10 +331,10 @@ Partial Public Class Settings
 
     Private Sub deleteInfectedItemMethod(sender As Object, e As EventArgs)
         Try
-            Dim Path As String = CStr(FileInfoGridView.Rows(hti.RowIndex).Cells(1).Value)
+            Dim processName As String = CStr(FileInfoGridView.Rows(hti.RowIndex).Cells(1).Value)
             Dim newPath As String = CStr(FileInfoGridView.Rows(hti.RowIndex).Cells(2).Value)
-            Dim Name As String = CStr(FileInfoGridView.Rows(hti.RowIndex).Cells(3).Value)
-            Dim ExistingPath = AppPaths.GetRootFolder() & "\quarantine\" & Path & ".vsq"
+            Dim hash As String = CStr(FileInfoGridView.Rows(hti.RowIndex).Cells(3).Value)
+            Dim ExistingPath = AppPaths.GetRootFolder() & "\quarantine\" & processName & ".vsq"
 
             'restore operation
             If System.Windows.Forms.MessageBox.Show("restore " & newPath, "BrasaVik", System.Windows.Forms.MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
@@ -342,7 +342,7 @@ Partial Public Class Settings
                 If File.Exists(ExistingPath) Then
                     My.Computer.FileSystem.MoveFile(ExistingPath, newPath)
                 End If
-                _Main.quarantineStorage.RemoveItem(New UserLogItem(DateTime.Now, "", "restored infected file", Path, newPath, Name))
+                _Main.quarantineStorage.RemoveItem(New UserLogItem(DateTime.Now, "", "restored infected file", processName, newPath, hash))
             Else
 
                 Exit Sub
