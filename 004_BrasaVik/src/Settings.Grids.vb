@@ -205,7 +205,7 @@ Partial Public Class Settings
 
 		Me.Refresh()
 	End Sub
-	Private Sub Label12_Click(sender As Object, e As EventArgs)
+	Private Sub ResetDetectionCounter_Click(sender As Object, e As EventArgs)
 		If MessageBox.Show(My.Strings.DoYouWantToResetToZero, My.Strings.DoYouWantToResetToZero, MessageBoxButtons.YesNo, _
 											   MessageBoxIcon.Exclamation) = DialogResult.Yes Then
 			CntDetects = 0

@@ -231,7 +231,7 @@ Partial Public Class Settings
         AddHandler dgUserLog.MouseWheel, AddressOf Logs_scroll
         AddHandler DenyFileHashToolStripMenuItem.Click, AddressOf DenyFileHashToolStripMenuItem_Click
         AddHandler DenyProcessHashToolStripMenuItem.Click, AddressOf DenyProcessHashToolStripMenuItem_Click
-        AddHandler Button_Reset.Click, AddressOf Label12_Click
+        AddHandler Button_Reset.Click, AddressOf ResetDetectionCounter_Click
 
         ' Command-line filters
         cmsCommandlineEntry.Items.Add(RemoveCommandlineToolStripMenuItem)
