@@ -97,7 +97,7 @@ Partial Public Class UserPrompt
         End If
     End Sub
 
-    Private Sub FormStartPosition(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Private Sub UserPrompt_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Try
             Me.Visible = False
 
