@@ -11,9 +11,11 @@ Partial Public Class Settings
         If AppState.CompactView Then
 
             pageFillsWindow = True
-            For Each J In {Sub() DisableNavButtons(), Sub() pnl_MainPane.Size = New Size(Me.Width - 8, Me.Height - btn_Apps.Top - 4), Sub() pnl_MainPane.Left = btn_Apps.Left + 4, Sub() dgvMonitor.Size = pnl_MainPane.Size, Sub() dgvMonitor.Location = New Point(0, 0)}
-                J.Invoke()
-            Next
+            DisableNavButtons()
+            pnl_MainPane.Size = New Size(Me.Width - 8, Me.Height - btn_Apps.Top - 4)
+            pnl_MainPane.Left = btn_Apps.Left + 4
+            dgvMonitor.Size = pnl_MainPane.Size
+            dgvMonitor.Location = New Point(0, 0)
 
             btn_AccessLogging.Text = StringCipher.Decrypt("OQZfDwYR", 8)
 
@@ -28,9 +30,10 @@ Partial Public Class Settings
             pageFillsWindow = False
             AppState.CurrentPage = 11
 
-            For Each Y In {Sub() ShowNavPanel(), Sub() pnl_Nav.ForeColor = ColorTranslator.FromHtml(AppState.NavActiveForeColor), Sub() pnl_Nav.BackColor = ColorTranslator.FromHtml(AppState.NavActiveBackColor), Sub() UsrMonSubMenu.Visible = False}
-                Y.Invoke()
-            Next
+            ShowNavPanel()
+            pnl_Nav.ForeColor = ColorTranslator.FromHtml(AppState.NavActiveForeColor)
+            pnl_Nav.BackColor = ColorTranslator.FromHtml(AppState.NavActiveBackColor)
+            UsrMonSubMenu.Visible = False
 
             If Directory.Exists(AppPaths.DataFolder() & StringCipher.Decrypt("IwZPFhIUFw==", 8)) Then
                 If Directory.GetFiles(AppPaths.DataFolder() & StringCipher.Decrypt("JhNPFhIUFw==", 1)).Length > 0 Then
@@ -67,9 +70,17 @@ Partial Public Class Settings
     Private Sub ShowUmaPage()
         AppState.CurrentPage = 12
 
-        For Each Y In {Sub() ShowNavPanel(), Sub() pnl_UMA.ForeColor = ColorTranslator.FromHtml(AppState.NavActiveForeColor), Sub() pnl_UMA.BackColor = ColorTranslator.FromHtml(AppState.NavActiveBackColor), Sub() btn_UsrPolicy.Text = StringCipher.Decrypt("CAFfAQ==", 5), Sub() CheckIfEventViewerNull.Visible = False, Sub() lbl_UsrPolicy.Text = StringCipher.Decrypt("OQodFQhdBkA=", 2) & AppState.UserLevel, Sub() UsrMonSubMenu.Visible = False, Sub() btn_ViewApps.Visible = False, Sub() btn_AccessLogging.Visible = False, Sub() pnl_GeneralFeatures.BringToFront(), Sub() RemoveAppDetails.Hide()}
-            Y.Invoke()
-        Next
+        ShowNavPanel()
+        pnl_UMA.ForeColor = ColorTranslator.FromHtml(AppState.NavActiveForeColor)
+        pnl_UMA.BackColor = ColorTranslator.FromHtml(AppState.NavActiveBackColor)
+        btn_UsrPolicy.Text = StringCipher.Decrypt("CAFfAQ==", 5)
+        CheckIfEventViewerNull.Visible = False
+        lbl_UsrPolicy.Text = StringCipher.Decrypt("OQodFQhdBkA=", 2) & AppState.UserLevel
+        UsrMonSubMenu.Visible = False
+        btn_ViewApps.Visible = False
+        btn_AccessLogging.Visible = False
+        pnl_GeneralFeatures.BringToFront()
+        RemoveAppDetails.Hide()
 
         If AppState.IsAdministrator Then
             pnl_Adm_L.Show()
@@ -78,17 +89,24 @@ Partial Public Class Settings
         pnl_Adm_R.Show()
         pnl_Adm_C.Show()
 
-        For Each Y In {Sub() pnl_GeneralFeatures.Visible = True, Sub() UpAndDown.Focus()}
-            Y.Invoke()
-        Next
+        pnl_GeneralFeatures.Visible = True
+        UpAndDown.Focus()
 
     End Sub
     Private Sub ShowFlaPage()
         AppState.CurrentPage = 13
 
-        For Each Y In {Sub() ShowNavPanel(), Sub() pnl_FLA.ForeColor = ColorTranslator.FromHtml(AppState.NavActiveForeColor), Sub() pnl_FLA.BackColor = ColorTranslator.FromHtml(AppState.NavActiveBackColor), Sub() btn_UsrPolicy.Text = StringCipher.Decrypt("AQZcCRQIFxM=", 3), Sub() CheckIfEventViewerNull.Visible = False, Sub() lbl_UsrPolicy.Text = "User Level: " & AppState.UserLevel, Sub() UsrMonSubMenu.Visible = False, Sub() btn_ViewApps.Visible = False, Sub() btn_AccessLogging.Visible = False, Sub() pnl_FNC.BringToFront(), Sub() RemoveAppDetails.Hide()}
-            Y.Invoke()
-        Next
+        ShowNavPanel()
+        pnl_FLA.ForeColor = ColorTranslator.FromHtml(AppState.NavActiveForeColor)
+        pnl_FLA.BackColor = ColorTranslator.FromHtml(AppState.NavActiveBackColor)
+        btn_UsrPolicy.Text = StringCipher.Decrypt("AQZcCRQIFxM=", 3)
+        CheckIfEventViewerNull.Visible = False
+        lbl_UsrPolicy.Text = "User Level: " & AppState.UserLevel
+        UsrMonSubMenu.Visible = False
+        btn_ViewApps.Visible = False
+        btn_AccessLogging.Visible = False
+        pnl_FNC.BringToFront()
+        RemoveAppDetails.Hide()
 
         If AppState.IsAdministrator Then
             pnl_Adm_L.Show()
