@@ -21,7 +21,7 @@ Partial Public Class Settings
 
             If System.IO.Directory.Exists(AppPaths.DataFolder() & StringCipher.Decrypt("J0hTBhg=", 2)) Then
                 If System.IO.Directory.GetFiles(AppPaths.DataFolder() & StringCipher.Decrypt("GhtTDwgfAkIE", 3)).Length > 0 Then
-                    btn_AccessLogging.Visible = 1
+                    btn_AccessLogging.Visible = True
                 End If
             End If
 
@@ -37,7 +37,7 @@ Partial Public Class Settings
 
             If Directory.Exists(AppPaths.DataFolder() & StringCipher.Decrypt("IwZPFhIUFw==", 8)) Then
                 If Directory.GetFiles(AppPaths.DataFolder() & StringCipher.Decrypt("JhNPFhIUFw==", 1)).Length > 0 Then
-                    btn_ViewApps.Visible = 1
+                    btn_ViewApps.Visible = True
                 End If
             End If
 
